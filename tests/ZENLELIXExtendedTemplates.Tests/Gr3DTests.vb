@@ -1,0 +1,149 @@
+Imports ZENLELIX.NAUtil.Gr3D
+
+Public Class Gr3DTests
+
+    Private Shared Function P(x As Double, y As Double, z As Double) As sPoint3D
+        Return New sPoint3D(x, y, z)
+    End Function
+
+    Private Shared Sub Near(e As sPoint3D, a As sPoint3D)
+        Assert.True(e.DistanceFromPoint(a) < 0.000001, $"expected ({e.X}, {e.Y}, {e.Z}), got ({a.X}, {a.Y}, {a.Z})")
+    End Sub
+
+    ' True when the winding's face normal agrees with the stored normal N1.
+    Private Shared Function Faces(t As cGMTriangle) As Boolean
+        Return t.Pt2.Minus(t.Pt1).Cross(t.Pt3.Minus(t.Pt1)).Dot(t.N1) > 0
+    End Function
+
+    <Fact>
+    Public Sub CollectionMirrorsScalesRotatesAndMovesPointsAndNormals()
+        Dim tri As New cGMTriangle(P(0, 0, 1), P(1, 0, 1), P(0, 1, 1))
+        Dim poly As New cGMPolygon("A1", {New sPoint3D, P(0, 0, 0), P(2, 0, 0), P(2, 1, 0), P(0, 1, 0)}, 0.5)
+        Dim m As New cGMEntities
+        m.Add(tri) : m.Add(poly)
+
+        m.MirrorAboutAxis(eMirrorPlaneTypes.MA_XY, True)
+        Near(P(0, 0, -1), tri.Pt1) : Near(P(0, 1, -1), tri.Pt2) : Near(P(0, 0, -1), tri.N1)
+        Assert.True(Faces(tri))
+        Near(P(0, 1, 0), poly.Points(1)) : Near(P(0, 0, 0), poly.Points(4))
+
+        m.Scale(2, 3, 4)
+        Near(P(0, 3, -4), tri.Pt2) : Near(P(0, 0, -1), tri.N2)
+        m.Rotate(eAxisDirections.Zaxis, 90)
+        Near(P(-3, 0, -4), tri.Pt2) : Near(P(0, 4, 0), poly.Points(3))
+        m.Rotate(eAxisDirections.GD_X1Dir, 90)
+        Near(P(0, 1, 0), tri.N1)
+        m.Move(1, 2, 3)
+        Near(P(-2, 6, 3), tri.Pt2) : Near(P(0, 1, 0), tri.N3)
+    End Sub
+
+    <Fact>
+    Public Sub PolygonSplitsIntoTrianglesWithPlateNormalAndClosedEdges()
+        ' A quad with one point inserted on its first edge: the fan gives one degenerate triangle.
+        Dim poly As New cGMPolygon("A1", {New sPoint3D, P(0, 0, 0), P(1, 0, 0), P(2, 0, 0), P(2, 2, 0), P(0, 2, 0)}, 0.5) With {.Color = 7}
+        Dim tris() As cGMTriangle = poly.GetTriangles(True)
+        Assert.Equal(4, tris.Length)
+        Assert.Null(tris(0))
+        Assert.False(tris(1).CheckNormalValid)
+        Assert.True(tris(2).CheckNormalValid And tris(3).CheckNormalValid)
+        Near(P(0, 0, 1), tris(2).N3) : Near(P(0, 0, 1), tris(1).N1)
+        Assert.Equal(7, tris(3).Color)
+
+        Dim edges As cGMEntities = poly.GetEdgeLines()
+        Assert.Equal(5, edges.Count)
+        Dim last As cGMLine = edges(5)
+        Near(P(0, 2, 0), last.Pt1) : Near(P(0, 0, 0), last.Pt2)
+        Assert.Equal(7, last.Color)
+    End Sub
+
+    <Fact>
+    Public Sub BoundsStartEmptyGrowAndResizeAboutTheirCentre()
+        Dim b As New sBounds3D
+        Assert.True(b.DiagonalLength > 1.7014117331926443E+38)
+        Dim m As New cGMEntities
+        m.Add(New cGMLine(1, 2, 3, 5, 4, 6, ""))
+        m.UpdateBounds(b)
+        Assert.Equal({1.0, 2, 3, 5, 4, 6}, {b.MinX, b.MinY, b.MinZ, b.MaxX, b.MaxY, b.MaxZ})
+        Assert.Equal(Math.Sqrt(29), b.DiagonalLength, 9)
+
+        Dim o As New sBounds3D(0)
+        m.UpdateBounds(o)
+        Assert.Equal({0.0, 0, 0, 5, 4, 6}, {o.MinX, o.MinY, o.MinZ, o.MaxX, o.MaxY, o.MaxZ})
+
+        Assert.Equal(3, b.AverageSize(), 9) ' widths 4, 2, 3
+        Assert.Equal({1.5, 1.5, 3, 4.5, 4.5, 6}, {b.MinX, b.MinY, b.MinZ, b.MaxX, b.MaxY, b.MaxZ})
+        b.ExpandShrink(2, 1, 1)
+        Assert.Equal(6, b.WidthX, 9)
+        b.ExpandShrink(1, 1, 1, False)
+        Assert.Equal({-0.5, 1, 2.5, 6.5, 5, 6.5}, {b.MinX, b.MinY, b.MinZ, b.MaxX, b.MaxY, b.MaxZ})
+        b.Scale(0.5, 2, 1)
+        Assert.Equal({-0.25, 2, 2.5, 3.25, 10, 6.5}, {b.MinX, b.MinY, b.MinZ, b.MaxX, b.MaxY, b.MaxZ})
+    End Sub
+
+    <Fact>
+    Public Sub GetEntitiesFiltersEverySynonymIntoANewCollection()
+        Dim tri As New cGMTriangle(P(0, 0, 0), P(1, 0, 0), P(0, 1, 0))
+        Dim lin As New cGMLine(0, 0, 0, 1, 0, 0, "")
+        Dim poly As New cGMPolygon("A1", {New sPoint3D, P(0, 0, 0), P(1, 0, 0), P(0, 1, 0)}, 1)
+        Dim pt As New cGMPoint(P(1, 1, 1))
+        Dim txt As New cGMText With {.Caption = "X"}
+        Dim m As New cGMEntities
+        For Each e As cGMEntity In {txt, pt, poly, lin, tri}
+            m.Add(e)
+        Next
+        For Each t In {eGeomEntityTypes.Triangle, eGeomEntityTypes.Triangle_3D, eGeomEntityTypes.eTriangles, eGeomEntityTypes.gmeTriangle, eGeomEntityTypes.CP_Triangle3D}
+            Assert.Same(tri, Assert.Single(m.GetEntities(t).Items.Skip(1)))
+        Next
+        For Each t In {eGeomEntityTypes.Line, eGeomEntityTypes.Line_3D, eGeomEntityTypes.gmeLine}
+            Assert.Same(lin, Assert.Single(m.GetEntities(t).Items.Skip(1)))
+        Next
+        For Each t In {eGeomEntityTypes.Polygon_3D, eGeomEntityTypes.CP_Polygon3D}
+            Assert.Same(poly, Assert.Single(m.GetEntities(t).Items.Skip(1)))
+        Next
+        Assert.Same(pt, m.GetEntities(eGeomEntityTypes.Point_3D)(1))
+        Assert.Same(txt, m.GetEntities(eGeomEntityTypes.eText)(1))
+
+        Dim tris As cGMEntities = m.GetEntities(eGeomEntityTypes.Triangle_3D)
+        tris.Add(m)
+        Assert.Equal(6, tris.Count)
+        Assert.Equal(5, m.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CollectionIsOneBasedWithNothingInSlotZero()
+        Dim m As New cGMEntities(0)
+        Assert.Null(m(0))
+        Assert.Equal(0, m.Count)
+        Dim lin As New cGMLine(0, 0, 0, 1, 0, 0, "")
+        m.Add(lin)
+        Assert.Null(m.Item(0))
+        Assert.Same(lin, m(1))
+        Assert.Equal(2, m.Items.Count)
+        Assert.Null(m.Items(0))
+    End Sub
+
+    <Fact>
+    Public Sub ArrowIsAClosedTriangleMeshFromOffsetToTipAndTakesTheColour()
+        ' As the axis arrows are made: shaft w, head 2w wide and 4w long, starting 2w out.
+        Dim a As New sArrow(0.2, 0.4, 0.8, P(0, 0, 0), P(4, 0, 0), 0.4, 0)
+        Dim mesh As cGMEntities = a.GetGlobalMesh(New cDisplaySettings().MeshPrefs)
+        Assert.Equal(12 * 6, mesh.Count) ' per side: tail disc 1, shaft 2, head base ring 2, cone 1
+        Assert.Equal(mesh.Count, mesh.GetEntities(eGeomEntityTypes.Triangle).Count)
+
+        Dim b As New sBounds3D
+        mesh.UpdateBounds(b)
+        Assert.Equal({0.4, -0.2, 4}, {b.MinX, Math.Round(b.MinY, 9), b.MaxX})
+
+        mesh.AssignColor(255)
+        For i As Integer = 1 To mesh.Count
+            Dim t As cGMTriangle = mesh(i)
+            Assert.True(t.CheckNormalValid And Faces(t))
+            Assert.Equal({255, 255, 255, 255}, {t.Color, t.Pt1.Color, t.Pt2.Color, t.Pt3.Color})
+            ' Every normal faces out: away from the axis, or backward on the two flat rings.
+            Dim c As New sPoint3D((t.Pt1.X + t.Pt2.X + t.Pt3.X) / 3, (t.Pt1.Y + t.Pt2.Y + t.Pt3.Y) / 3, (t.Pt1.Z + t.Pt2.Z + t.Pt3.Z) / 3)
+            Dim out As Double = If(Math.Abs(t.N1.X) > 0.99, -t.N1.X, t.N1.Y * c.Y + t.N1.Z * c.Z)
+            Assert.True(out > 0, $"triangle {i} faces in")
+        Next
+    End Sub
+
+End Class
