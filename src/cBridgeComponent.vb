@@ -189,29 +189,29 @@ Public Class cBridgeComponent
     ''' Each call returns a new empty collection, so callers may fill it without touching the
     ''' component.
     ''' </summary>
-    Public Overridable Function GetPointObjects() As ZENLELIXCommon.cSAPPoints
-        Return New ZENLELIXCommon.cSAPPoints()
+    Public Overridable Function GetPointObjects() As cSAPPoints
+        Return New cSAPPoints()
     End Function
 
-    Public Overridable Function GetFrameObjects() As List(Of ZENLELIXCommon.cSAPFrame)
-        Return New List(Of ZENLELIXCommon.cSAPFrame)()
+    Public Overridable Function GetFrameObjects() As List(Of cSAPFrame)
+        Return New List(Of cSAPFrame)()
     End Function
 
-    Public Overridable Function GetCableObjects() As List(Of ZENLELIXCommon.cSAPCable)
-        Return New List(Of ZENLELIXCommon.cSAPCable)()
+    Public Overridable Function GetCableObjects() As List(Of cSAPCable)
+        Return New List(Of cSAPCable)()
     End Function
 
-    Public Overridable Function GetShellObjects() As ZENLELIXCommon.cSAPShells
-        Return New ZENLELIXCommon.cSAPShells()
+    Public Overridable Function GetShellObjects() As cSAPShells
+        Return New cSAPShells()
     End Function
 
     'returns the solid objects in the component
-    Public Overridable Function GetSolidObjects() As List(Of ZENLELIXCommon.cSAPSolid)
-        Return New List(Of ZENLELIXCommon.cSAPSolid)()
+    Public Overridable Function GetSolidObjects() As List(Of cSAPSolid)
+        Return New List(Of cSAPSolid)()
     End Function
 
-    Public Overridable Function GetRestraints() As List(Of ZENLELIXCommon.cSAPRestraint)
-        Return New List(Of ZENLELIXCommon.cSAPRestraint)()
+    Public Overridable Function GetRestraints() As List(Of cSAPRestraint)
+        Return New List(Of cSAPRestraint)()
     End Function
 
     <System.ComponentModel.Browsable(False)>
@@ -258,9 +258,9 @@ Public Class cBridgeComponent
         Return aPts
     End Function
 
-    Protected Function GetSAPLineSection(inName As String, inBx As Double, inBy As Double) As ZENLELIXCommon.cSAPFrameSection
+    Protected Function GetSAPLineSection(inName As String, inBx As Double, inBy As Double) As cSAPFrameSection
         ' inBy is passed before inBx; keep this order when changing callers.
-        Dim aSect As New ZENLELIXCommon.cSAPFrameSection(inName, inBy, inBx)
+        Dim aSect As New cSAPFrameSection(inName, inBy, inBx)
         Return aSect
     End Function
 

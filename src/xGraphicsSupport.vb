@@ -35,7 +35,7 @@ Public Class xGraphicsSupport
     For N As Integer = 1 To Vc
       pClr(N) = inClr
     Next
-    inMod.Meshes.AddOneMesh(Vc, Fc, Fv, px, py, pz, pClr, nx, ny, nz)
+    inMod.Meshes.AddOneMesh(Vc, Fc, Fv, px, py, pz, pClr, nx, ny, nz, inClr)
 
 
   End Sub

@@ -11,7 +11,7 @@ Imports Microsoft.Win32
 Imports SAP2000v18
 
 Imports System.Drawing
-Imports System.Drawing.Drawing2D
+Imports Drawing2D = System.Drawing.Drawing2D
 Imports System.Drawing.Imaging
 
 Imports System.Windows.Forms

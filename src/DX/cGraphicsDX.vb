@@ -514,11 +514,11 @@ Partial Public Class cGraphicsDX
                 ' ShadowCreated is called once directly to fill it, and the Created handler covers
                 ' later re-creation.
                 If squareVertexBuffer Is Nothing Then
-                    squareVertexBuffer = New Direct3D.VertexBuffer(GetType(ShadowVertex), 4, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.WriteOnly, CustomVertex.TransformedColored.Format, Direct3D.Pool.Default)
+                    squareVertexBuffer = New Direct3D.VertexBuffer(GetType(ShadowVertex), 4, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.WriteOnly, Direct3D.CustomVertex.TransformedColored.Format, Direct3D.Pool.Default)
                     AddHandler squareVertexBuffer.Created, AddressOf ShadowCreated
                     ShadowCreated(squareVertexBuffer, Nothing)
                 ElseIf squareVertexBuffer.Disposed Then
-                    squareVertexBuffer = New Direct3D.VertexBuffer(GetType(ShadowVertex), 4, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.WriteOnly, CustomVertex.TransformedColored.Format, Microsoft.DirectX.Direct3D.Pool.Default)
+                    squareVertexBuffer = New Direct3D.VertexBuffer(GetType(ShadowVertex), 4, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.WriteOnly, Direct3D.CustomVertex.TransformedColored.Format, Microsoft.DirectX.Direct3D.Pool.Default)
                     AddHandler squareVertexBuffer.Created, AddressOf ShadowCreated
                     ShadowCreated(squareVertexBuffer, Nothing)
                 End If

@@ -41,7 +41,7 @@ Namespace DX
         ''' Turning the check off keeps the old rectangle, but both hit tests then fail. Always
         ''' returns True.
         ''' </summary>
-        Public Function SetHitTestParameter(ByVal inCheck As Boolean, ByVal inRect As Rectangle) As Boolean
+        Public Function SetHitTestParameter(ByVal inCheck As Boolean, Optional ByVal inRect As Rectangle = Nothing) As Boolean
             If inCheck Then
                 Me.check = inCheck
                 Me.rect = inRect
