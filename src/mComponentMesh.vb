@@ -1,0 +1,126 @@
+Imports ZENLELIX.NAUtil.Gr3D
+
+''' <summary>
+''' Mesh helpers shared by the template components. A ring or loop is a closed List(Of sPoint3D)
+''' (the first point is not repeated); every quad is a 4-corner cGMPolygon named "A" and its
+''' index in the mesh, so names stay unique within one component mesh.
+''' </summary>
+Friend Module mComponentMesh
+
+    Friend ReadOnly XDir As New sPoint3D(1, 0, 0)
+    Friend ReadOnly YDir As New sPoint3D(0, 1, 0)
+    Friend ReadOnly ZDir As New sPoint3D(0, 0, 1)
+
+    ''' <summary>
+    ''' The in-plane axes of the plane normal to inNormal: U = Z x normal (X when the normal is
+    ''' along Z), V = normal x U. For a normal along +X, U is +Y and V is +Z.
+    ''' </summary>
+    Private Sub PlaneAxes(ByVal inNormal As sPoint3D, ByRef u As sPoint3D, ByRef v As sPoint3D)
+        Dim n As sPoint3D = inNormal.Unit()
+        u = ZDir.Cross(n)
+        If u.Length < 0.000000001 Then u = XDir Else u = u.Unit()
+        v = n.Cross(u)
+    End Sub
+
+    ''' <summary>inCount points of the circle of diameter inDiameter about inCenter, normal to inNormal, starting on U.</summary>
+    Friend Function CircleRing(ByVal inCenter As sPoint3D, ByVal inNormal As sPoint3D, ByVal inDiameter As Double, ByVal inCount As Integer) As List(Of sPoint3D)
+        Dim u As sPoint3D, v As sPoint3D
+        PlaneAxes(inNormal, u, v)
+        Dim r As New List(Of sPoint3D)
+        For k As Integer = 0 To inCount - 1
+            Dim a As Double = 2 * Math.PI * k / inCount
+            r.Add(inCenter.Plus(u.Times(inDiameter / 2 * Math.Cos(a))).Plus(v.Times(inDiameter / 2 * Math.Sin(a))))
+        Next
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' The rectangle inWidth (along U) by inHeight (along V) about inCenter, normal to inNormal,
+    ''' from the (-U, -V) corner on; each side cut into ceil(side / inMaxSize) parts.
+    ''' </summary>
+    Friend Function RectangleRing(ByVal inCenter As sPoint3D, ByVal inNormal As sPoint3D, ByVal inWidth As Double, ByVal inHeight As Double, ByVal inMaxSize As Double) As List(Of sPoint3D)
+        Dim u As sPoint3D, v As sPoint3D
+        PlaneAxes(inNormal, u, v)
+        Dim corners() As sPoint3D = {u.Times(-inWidth / 2).Plus(v.Times(-inHeight / 2)), u.Times(inWidth / 2).Plus(v.Times(-inHeight / 2)),
+                                     u.Times(inWidth / 2).Plus(v.Times(inHeight / 2)), u.Times(-inWidth / 2).Plus(v.Times(inHeight / 2))}
+        Dim r As New List(Of sPoint3D)
+        For c As Integer = 0 To 3
+            Dim a As sPoint3D = corners(c), b As sPoint3D = corners((c + 1) Mod 4)
+            Dim n As Integer = Parts(b.Minus(a).Length, inMaxSize)
+            For k As Integer = 0 To n - 1
+                r.Add(inCenter.Plus(a).Plus(b.Minus(a).Times(k / n)))
+            Next
+        Next
+        Return r
+    End Function
+
+    ''' <summary>ceil(inLength / inSize), at least 1.</summary>
+    Friend Function Parts(ByVal inLength As Double, ByVal inSize As Double) As Integer
+        Return Math.Max(1, CInt(Math.Ceiling(inLength / inSize)))
+    End Function
+
+    ''' <summary>One quad between each pair of neighbouring points of two rings of equal count (the rings close).</summary>
+    Friend Sub AddQuads(ByVal inMesh As cGMEntities, ByVal inRing1 As List(Of sPoint3D), ByVal inRing2 As List(Of sPoint3D), ByVal inThickness As Double)
+        Dim n As Integer = inRing1.Count
+        For i As Integer = 0 To n - 1
+            Dim j As Integer = (i + 1) Mod n
+            inMesh.Add(New cGMPolygon("A" & (inMesh.Count + 1), {New sPoint3D, inRing1(i), inRing1(j), inRing2(j), inRing2(i)}, inThickness))
+        Next
+    End Sub
+
+    ''' <summary>inRows rows of quads from inRing1 to inRing2, the rows between them spaced evenly along each point's straight path.</summary>
+    Friend Sub AddRows(ByVal inMesh As cGMEntities, ByVal inRing1 As List(Of sPoint3D), ByVal inRing2 As List(Of sPoint3D), ByVal inRows As Integer, ByVal inThickness As Double)
+        Dim prev As List(Of sPoint3D) = inRing1
+        For k As Integer = 1 To inRows
+            Dim t As Double = k / inRows
+            Dim cur As List(Of sPoint3D) = If(k = inRows, inRing2, inRing1.Select(Function(p, i) p.Plus(inRing2(i).Minus(p).Times(t))).ToList)
+            AddQuads(inMesh, prev, cur, inThickness)
+            prev = cur
+        Next
+    End Sub
+
+    ''' <summary>Sweeps inRing inLength along inDir (ceil(length / inSizeLong) divisions) and returns the end ring.</summary>
+    Friend Function SweepStraight(ByVal inMesh As cGMEntities, ByVal inRing As List(Of sPoint3D), ByVal inDir As sPoint3D, ByVal inLength As Double, ByVal inSizeLong As Double, ByVal inThickness As Double) As List(Of sPoint3D)
+        Dim d As sPoint3D = inDir.Unit().Times(inLength)
+        Dim r As List(Of sPoint3D) = inRing.Select(Function(p) p.Plus(d)).ToList
+        AddRows(inMesh, inRing, r, Parts(inLength, inSizeLong), inThickness)
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' Sweeps inRing by inDegrees (positive = counter-clockwise seen from +Z) about the Z-parallel
+    ''' axis through inCenter, the path at inRadius from it: ceil(arc length / inSizeLong)
+    ''' divisions, at least one per 15 degrees. Returns the end ring.
+    ''' </summary>
+    Friend Function SweepArc(ByVal inMesh As cGMEntities, ByVal inRing As List(Of sPoint3D), ByVal inCenter As sPoint3D, ByVal inDegrees As Double, ByVal inRadius As Double, ByVal inSizeLong As Double, ByVal inThickness As Double) As List(Of sPoint3D)
+        Dim n As Integer = Math.Max(Parts(Math.Abs(inDegrees) * Math.PI / 180 * inRadius, inSizeLong), Parts(Math.Abs(inDegrees), 15))
+        Dim prev As List(Of sPoint3D) = inRing
+        For k As Integer = 1 To n
+            Dim a As Double = inDegrees * k / n
+            Dim cur As List(Of sPoint3D) = inRing.Select(Function(p) p.Minus(inCenter).Rotated(eAxisDirections.Zaxis, a).Plus(inCenter)).ToList
+            AddQuads(inMesh, prev, cur, inThickness)
+            prev = cur
+        Next
+        Return prev
+    End Function
+
+    ''' <summary>Each point of inRing moved along inDir onto the plane through inPlanePoint normal to inPlaneNormal.</summary>
+    Friend Function ProjectRing(ByVal inRing As List(Of sPoint3D), ByVal inDir As sPoint3D, ByVal inPlanePoint As sPoint3D, ByVal inPlaneNormal As sPoint3D) As List(Of sPoint3D)
+        Return inRing.Select(Function(p) p.Plus(inDir.Times(inPlanePoint.Minus(p).Dot(inPlaneNormal) / inDir.Dot(inPlaneNormal)))).ToList
+    End Function
+
+    ''' <summary>
+    ''' The mitre ring at inCorner where a leg along inDir1 meets a leg along inDir2: inRing (a
+    ''' ring of the first leg) moved along inDir1 onto the plane that halves the angle between the
+    ''' legs (normal inDir1 + inDir2, both unit).
+    ''' </summary>
+    Friend Function MitreRing(ByVal inRing As List(Of sPoint3D), ByVal inDir1 As sPoint3D, ByVal inCorner As sPoint3D, ByVal inDir2 As sPoint3D) As List(Of sPoint3D)
+        Return ProjectRing(inRing, inDir1, inCorner, inDir1.Unit().Plus(inDir2.Unit()))
+    End Function
+
+    ''' <summary>Quads between two closed loops of equal count in one plane: ceil(largest gap / inMaxSize) rows.</summary>
+    Friend Sub Loft(ByVal inMesh As cGMEntities, ByVal inLoop1 As List(Of sPoint3D), ByVal inLoop2 As List(Of sPoint3D), ByVal inMaxSize As Double, ByVal inThickness As Double)
+        AddRows(inMesh, inLoop1, inLoop2, Parts(inLoop1.Select(Function(p, i) p.DistanceFromPoint(inLoop2(i))).Max, inMaxSize), inThickness)
+    End Sub
+
+End Module
