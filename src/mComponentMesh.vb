@@ -123,4 +123,26 @@ Friend Module mComponentMesh
         AddRows(inMesh, inLoop1, inLoop2, Parts(inLoop1.Select(Function(p, i) p.DistanceFromPoint(inLoop2(i))).Max, inMaxSize), inThickness)
     End Sub
 
+    ''' <summary>
+    ''' The rectangle inWidth (along X) by inLength (along Y) about the origin in the XY plane, met by
+    ''' the rays from the origin through the points of inRing (so at the same angles); then each corner
+    ''' replaces the point nearest to it, so the loop keeps the whole outline.
+    ''' </summary>
+    Friend Function RectangleAt(ByVal inRing As List(Of sPoint3D), ByVal inWidth As Double, ByVal inLength As Double) As List(Of sPoint3D)
+        Dim r As List(Of sPoint3D) = inRing.Select(Function(p) p.Times(Math.Min(inWidth / 2 / Math.Abs(p.X), inLength / 2 / Math.Abs(p.Y)))).ToList
+        For Each c As sPoint3D In {New sPoint3D(inWidth / 2, inLength / 2, 0), New sPoint3D(-inWidth / 2, inLength / 2, 0), New sPoint3D(-inWidth / 2, -inLength / 2, 0), New sPoint3D(inWidth / 2, -inLength / 2, 0)}
+            r(Enumerable.Range(0, r.Count).OrderBy(Function(i) r(i).DistanceFromPoint(c)).First) = c
+        Next
+        Return r
+    End Function
+
+    ''' <summary>One quad per cell of the grid of the lines x = inXs and y = inYs in the XY plane.</summary>
+    Friend Sub AddGrid(ByVal inMesh As cGMEntities, ByVal inXs() As Double, ByVal inYs() As Double, ByVal inThickness As Double)
+        For i As Integer = 0 To inXs.Length - 2
+            For j As Integer = 0 To inYs.Length - 2
+                inMesh.Add(New cGMPolygon("A" & (inMesh.Count + 1), {New sPoint3D, New sPoint3D(inXs(i), inYs(j), 0), New sPoint3D(inXs(i + 1), inYs(j), 0), New sPoint3D(inXs(i + 1), inYs(j + 1), 0), New sPoint3D(inXs(i), inYs(j + 1), 0)}, inThickness))
+            Next
+        Next
+    End Sub
+
 End Module
