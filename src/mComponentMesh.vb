@@ -123,4 +123,26 @@ Friend Module mComponentMesh
         AddRows(inMesh, inLoop1, inLoop2, Parts(inLoop1.Select(Function(p, i) p.DistanceFromPoint(inLoop2(i))).Max, inMaxSize), inThickness)
     End Sub
 
+    ''' <summary>
+    ''' Two straight legs from inRing (at the origin, normal to +X): leg 1 inLeg1 along +X to the
+    ''' mitre ring, leg 2 inLeg2 along +X turned inDegrees toward +Y. Returns the end ring.
+    ''' </summary>
+    Friend Function SweepMitred(ByVal inMesh As cGMEntities, ByVal inRing As List(Of sPoint3D), ByVal inLeg1 As Double, ByVal inDegrees As Double, ByVal inLeg2 As Double, ByVal inSizeLong As Double, ByVal inThickness As Double) As List(Of sPoint3D)
+        Dim d2 As sPoint3D = XDir.Rotated(eAxisDirections.Zaxis, inDegrees)
+        Dim aCorner As sPoint3D = XDir.Times(inLeg1)
+        Dim aMitre As List(Of sPoint3D) = MitreRing(inRing, XDir, aCorner, d2)
+        Dim aEnd As List(Of sPoint3D) = ProjectRing(aMitre, d2, aCorner.Plus(d2.Times(inLeg2)), d2)
+        AddRows(inMesh, inRing, aMitre, Parts(inLeg1, inSizeLong), inThickness)
+        AddRows(inMesh, aMitre, aEnd, Parts(inLeg2, inSizeLong), inThickness)
+        Return aEnd
+    End Function
+
+    ''' <summary>Clears inPlanes and adds one end plane for each ring.</summary>
+    Friend Sub SetEndPlanes(ByVal inPlanes As List(Of cComponentEndPlane), ByVal ParamArray inRings() As List(Of sPoint3D))
+        inPlanes.Clear()
+        For Each r As List(Of sPoint3D) In inRings
+            inPlanes.Add(New cComponentEndPlane(r))
+        Next
+    End Sub
+
 End Module
