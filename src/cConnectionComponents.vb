@@ -61,11 +61,10 @@ Public Class cConnectionPipeRectPlate
     Public Property PlateThickness As Double
 
     Protected Overrides Function GetLocalMesh() As cGMEntities
-        m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aRing As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial)
         Loft(r, aRing, RectangleAt(aRing, PlateWidth, PlateLength), m_MaxMeshSizeAve, PlateThickness)
-        m_EndPlanes.Add(New cComponentEndPlane(SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness)))
+        SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness))
         Return r
     End Function
 
@@ -125,11 +124,10 @@ Public Class cConnectionPipeCirclePlate
     Public Property PlateThickness As Double
 
     Protected Overrides Function GetLocalMesh() As cGMEntities
-        m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aRing As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial)
         Loft(r, aRing, CircleRing(New sPoint3D, ZDir, PlateDiameter, m_NumMeshRadial), m_MaxMeshSizeAve, PlateThickness)
-        m_EndPlanes.Add(New cComponentEndPlane(SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness)))
+        SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness))
         Return r
     End Function
 
@@ -190,13 +188,11 @@ Public Class cConnectionPipePipe2
     Public Property Length2 As Double
 
     Protected Overrides Function GetLocalMesh() As cGMEntities
-        m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aJoint As New sPoint3D(Length1, 0, 0)
         Dim aRing1 As List(Of sPoint3D) = CircleRing(aJoint, XDir, Diameter1, m_NumMeshRadial), aRing2 As List(Of sPoint3D) = CircleRing(aJoint, XDir, Diameter2, m_NumMeshRadial)
         Loft(r, aRing2, aRing1, m_MaxMeshSizeAve, Thickness)
-        m_EndPlanes.Add(New cComponentEndPlane(SweepStraight(r, aRing1, XDir.Times(-1), Length1, m_MeshSizeLong, Thickness)))
-        m_EndPlanes.Add(New cComponentEndPlane(SweepStraight(r, aRing2, XDir, Length2, m_MeshSizeLong, Thickness)))
+        SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing1, XDir.Times(-1), Length1, m_MeshSizeLong, Thickness), SweepStraight(r, aRing2, XDir, Length2, m_MeshSizeLong, Thickness))
         Return r
     End Function
 
