@@ -11,7 +11,7 @@ Imports SharpDX
 ''' GetLocalMesh, and supplies triangles and edge lines for display. Derived parts override
 ''' GetLocalMesh to supply the geometry.
 ''' </summary>
-<TypeConverter(GetType(PropertyNameSorter))> _
+<TypeConverter(GetType(cTemplateComponent.PropertyNameSorter))> _
 <ZENLELIX.ZENLELIXCommon.cClassIDAttribute("e24bf957-8438-4351-92ad-e9b7555885e2")> _
 Public Class cTemplateComponent
     Inherits cBaseObject
@@ -711,7 +711,7 @@ End Class 'cTemplateComponent
 ''' Piping connection part. It adds no data of its own and inherits all mesh and display
 ''' behaviour, but keeps its own class version in the stream.
 ''' </summary>
-<TypeConverter(GetType(PropertyNameSorter))> _
+<TypeConverter(GetType(cPipingConnection.PropertyNameSorter))> _
 <ZENLELIX.ZENLELIXCommon.cClassIDAttribute("3d93e10c-8c64-46c2-952c-df76dd1241df")> _
 Public Class cPipingConnection
     Inherits cTemplateComponent

@@ -920,7 +920,7 @@ Public Class fModelView
         ' Each line takes two vertex slots, one for each end point.
         Dim allModel(ncount * 2 - 1) As DX11.Graphics.Lines.ModelFormat
         Dim actualNum As Integer = -1
-        For i As Integer = 0 To ncount - 1
+        For i As Integer = 1 To ncount
             Dim tEnt As Gr3D.cGMEntity = tentities.Item(i)
             If TypeOf (tEnt) Is Gr3D.cGMLine Then
                 Dim li As Gr3D.cGMLine = CType(tEnt, Gr3D.cGMLine)

@@ -1132,7 +1132,7 @@ Public Class fPipingMain
         Dim NumLines As Integer = Items.Count
         Dim myModel() As Lines.ModelFormat = New Lines.ModelFormat(NumLines * 2 - 1) {}
         Dim II As Integer = -1
-        For T As Integer = 0 To NumLines - 1
+        For T As Integer = 1 To NumLines
             If TypeOf Items.Item(T) Is cGMLine Then
                 Dim ThisTri As cGMLine = DirectCast(Items.Item(T), cGMLine)
                 Dim myArgb As Integer
@@ -1302,7 +1302,7 @@ Public Class fPipingMain
             Dim nearPlane As Double = myDispSet.ViewSetting.NearPlane
             Dim farplane As Double = myDispSet.ViewSetting.FarPlane
             '
-            Dim pre As sDXSettings
+            Dim pre As cGraphicsDX.sDXSettings
             If dx Is Nothing Then
                 '
                 dx = New cGraphicsDX(1, picMain, vrEye, vrFocus, m_OrthoView, m_AperAngle, farplane, nearPlane)
