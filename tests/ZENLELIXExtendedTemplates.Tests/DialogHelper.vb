@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Drives fPipingMain as a user does; modal dialogs are answered from a timer.</summary>
 Friend Module DialogHelper
 
