@@ -72,7 +72,11 @@ Namespace ZENLELIX.ZENLELIXCommon.DX11.Graphics
         ''' into a buffer first so a drag does not flicker.
         ''' </summary>
         Friend Sub Render(near As Single, depth As Single)
-            If Target Is Nothing Then Return
+            ' Drawn after the current message, so a double-buffered paint in progress cannot cover it.
+            If Target IsNot Nothing AndAlso Target.IsHandleCreated Then Target.BeginInvoke(New Action(Of Single, Single)(AddressOf Draw), near, depth)
+        End Sub
+
+        Private Sub Draw(near As Single, depth As Single)
             Dim w As Integer = Target.ClientSize.Width, h As Integer = Target.ClientSize.Height
             If w = 0 OrElse h = 0 Then Return
             Dim viewProj As Matrix = Matrix.LookAtRH(Camera.Position, Camera.Focus, Vector3.UnitZ) * Matrix.PerspectiveFovRH(FieldOfView, CSng(w / h), near, depth)

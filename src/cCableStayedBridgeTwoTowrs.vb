@@ -1,0 +1,194 @@
+Imports ZENLELIX.NAUtil.Gr3D
+
+''' <summary>
+''' A two-tower cable-stayed bridge: a deck over the side and main spans, a pylon at each tower
+''' for each cable plane, and the stays between pylons and deck.
+''' </summary>
+Public Class cCableStayedBridgeTwoTowrs
+    Inherits cObjectsModel
+
+    Public Property SideSpan As Double = 250
+    Public Property MainSpan As Double = 600
+    Public Property DeckWidth As Double = 40
+    Public Property DeckDepth As Double = 8
+    ''' <summary>Height of the pylons above the deck.</summary>
+    Public Property PylonHeight As Double = 150
+    Public Property PylonWidth As Double = 8
+    Public Property StaysPerSide As Integer = 8
+    Public ReadOnly Property Parts As New List(Of cBridgeComponent)
+
+    ''' <summary>
+    ''' Rebuilds the parts. Stays toward the bridge ends lie in inEndPlanes, those toward mid-span in
+    ''' inMidPlanes; Harp spaces the pylon anchors up the top half of the pylon, Fan puts them all
+    ''' at the top.
+    ''' </summary>
+    Public Overrides Function InitializeDefaultTemplate(ByVal inType As BridgeTemplateTypes, ByVal inCablePattern As StayCablePatternTypes, ByVal inEndPlanes As StayCablePlanes, ByVal inMidPlanes As StayCablePlanes) As Boolean
+        Parts.Clear()
+        Parts.Add(New cBridgeDeck With {.Name = "Deck", .Length = 2 * SideSpan + MainSpan, .Width = DeckWidth, .Depth = DeckDepth})
+        For Each towerX As Double In {SideSpan, SideSpan + MainSpan}
+            ' The outer side reaches the deck end, the inner side mid-span.
+            Dim sides = {(Dir:=If(towerX = SideSpan, -1, 1), Reach:=SideSpan, Planes:=PlaneOffsets(inEndPlanes)),
+                         (Dir:=If(towerX = SideSpan, 1, -1), Reach:=MainSpan / 2, Planes:=PlaneOffsets(inMidPlanes))}
+            For Each y As Double In sides(0).Planes.Union(sides(1).Planes)
+                Parts.Add(New cBridgePylon With {.Name = "Pylon" & Parts.Count, .X0 = towerX, .Y0 = y, .Width = PylonWidth, .Height = PylonHeight})
+            Next
+            For Each side In sides
+                For Each y As Double In side.Planes
+                    For i As Integer = 1 To StaysPerSide
+                        Dim topZ As Double = If(inCablePattern = StayCablePatternTypes.Fan, PylonHeight, PylonHeight / 2 * (1 + i / StaysPerSide))
+                        Parts.Add(New cBridgeStayCable With {.Name = "Stay" & Parts.Count,
+                            .PylonAnchor = New sPoint3D(towerX, y, topZ),
+                            .DeckAnchor = New sPoint3D(towerX + side.Dir * side.Reach * i / StaysPerSide, y, 0)})
+                    Next
+                Next
+            Next
+        Next
+        Return True
+    End Function
+
+    ''' <summary>Single: the deck centre line; Double: both deck edges.</summary>
+    Private Function PlaneOffsets(ByVal inPlanes As StayCablePlanes) As Double()
+        Return If(inPlanes = StayCablePlanes.Single, {0.0}, {-DeckWidth / 2, DeckWidth / 2})
+    End Function
+
+    Public Overrides Function ComputeBounds() As sBounds3D
+        Dim b As New sBounds3D
+        For Each p In Parts
+            p.UpdateBounds(b)
+        Next
+        Return b
+    End Function
+
+    Public Overrides Function UpdateDisplay(ByVal inDx As DX.cGraphicsDX, ByVal inDispSetting As cDisplaySettings) As Boolean
+        For Each p In Parts
+            p.UpdateDisplay(inDx, inDx.GraphicsObjects, Name, CType(inDispSetting, cDisplaySettingsPiping))
+        Next
+        If inDispSetting.VisibleEnities.Axis Then AddAxisToView(inDx, inDispSetting)
+        Return True
+    End Function
+
+    Public Function GetTriangles(ByVal inDispSetting As cDisplaySettingsPiping) As cGMEntities
+        Dim r As New cGMEntities
+        For Each p In Parts
+            r.Add(p.GetTriangles(Name, inDispSetting))
+        Next
+        Return r
+    End Function
+
+    Public Function GetLines(ByVal inDispSetting As cDisplaySettingsPiping) As cGMEntities
+        Dim r As New cGMEntities
+        For Each p In Parts
+            r.Add(p.GetLines(Name, inDispSetting))
+        Next
+        Return r
+    End Function
+End Class
+
+''' <summary>The box-section deck along +X from (X0, Y0, Z0).</summary>
+Public Class cBridgeDeck
+    Inherits cBridgeComponent
+
+    Public Length, Width, Depth As Double
+
+    Public Sub New()
+        BridgeObjectType = BridgeObjectTypes.Deck
+    End Sub
+
+    Public Sub New(ByVal value As cBridgeDeck)
+        MyBase.New(value)
+        BridgeObjectType = BridgeObjectTypes.Deck
+        Length = value.Length : Width = value.Width : Depth = value.Depth
+    End Sub
+
+    Public Overrides Function Clone() As ZENLELIXCommon.cModelBase
+        Return New cBridgeDeck(Me)
+    End Function
+
+    Public Overrides Function GetGeometicMesh(ByVal inDispSetting As cDisplaySettings) As cGMEntities
+        Return SweepSection(GetPointsForXSSection(Width, Depth), New sPoint3D(X0, Y0, Z0), New sPoint3D(0, 1, 0), New sPoint3D(0, 0, 1), New sPoint3D(Length, 0, 0))
+    End Function
+
+    Public Overrides Sub UpdateBounds(ByRef inB As sBounds3D)
+        GetGeometicMesh(Nothing).UpdateBounds(inB)
+    End Sub
+End Class
+
+''' <summary>A box-section pylon up +Z from (X0, Y0, Z0).</summary>
+Public Class cBridgePylon
+    Inherits cBridgeComponent
+
+    Public Width, Height As Double
+
+    Public Sub New()
+        BridgeObjectType = BridgeObjectTypes.Pylon
+    End Sub
+
+    Public Sub New(ByVal value As cBridgePylon)
+        MyBase.New(value)
+        BridgeObjectType = BridgeObjectTypes.Pylon
+        Width = value.Width : Height = value.Height
+    End Sub
+
+    Public Overrides Function Clone() As ZENLELIXCommon.cModelBase
+        Return New cBridgePylon(Me)
+    End Function
+
+    Public Overrides Function GetGeometicMesh(ByVal inDispSetting As cDisplaySettings) As cGMEntities
+        Return SweepSection(GetPointsForXSSection(Width, Width), New sPoint3D(X0, Y0, Z0), New sPoint3D(1, 0, 0), New sPoint3D(0, 1, 0), New sPoint3D(0, 0, Height))
+    End Function
+
+    Public Overrides Sub UpdateBounds(ByRef inB As sBounds3D)
+        GetGeometicMesh(Nothing).UpdateBounds(inB)
+    End Sub
+End Class
+
+''' <summary>A stay from its pylon anchor to its deck anchor.</summary>
+Public Class cBridgeStayCable
+    Inherits cBridgeComponent
+
+    Public PylonAnchor, DeckAnchor As sPoint3D
+
+    Public Sub New()
+        BridgeObjectType = BridgeObjectTypes.Cable
+    End Sub
+
+    Public Sub New(ByVal value As cBridgeStayCable)
+        MyBase.New(value)
+        BridgeObjectType = BridgeObjectTypes.Cable
+        PylonAnchor = value.PylonAnchor : DeckAnchor = value.DeckAnchor
+    End Sub
+
+    Public Overrides Function Clone() As ZENLELIXCommon.cModelBase
+        Return New cBridgeStayCable(Me)
+    End Function
+
+    Public Overrides Function GetGeometicMesh(ByVal inDispSetting As cDisplaySettings) As cGMEntities
+        Dim r As New cGMEntities
+        r.Add(New cGMLine(PylonAnchor.X, PylonAnchor.Y, PylonAnchor.Z, DeckAnchor.X, DeckAnchor.Y, DeckAnchor.Z, ""))
+        Return r
+    End Function
+
+    Public Overrides Sub UpdateBounds(ByRef inB As sBounds3D)
+        GetGeometicMesh(Nothing).UpdateBounds(inB)
+    End Sub
+End Class
+
+Friend Module mBridgeMesh
+    ''' <summary>
+    ''' Sweeps a 1-based section outline (its X along inU, its Y along inV) from inOrigin by
+    ''' inRun: two triangles for each outline edge, and the outline as lines at both ends.
+    ''' </summary>
+    Function SweepSection(ByVal inOutline() As sPoint3D, ByVal inOrigin As sPoint3D, ByVal inU As sPoint3D, ByVal inV As sPoint3D, ByVal inRun As sPoint3D) As cGMEntities
+        Dim r As New cGMEntities
+        Dim At = Function(k As Integer, t As Double) inOrigin.Plus(inU.Times(inOutline(k).X)).Plus(inV.Times(inOutline(k).Y)).Plus(inRun.Times(t))
+        For k As Integer = 1 To inOutline.Length - 2
+            r.Add(New cGMTriangle(At(k, 0), At(k + 1, 0), At(k + 1, 1)))
+            r.Add(New cGMTriangle(At(k, 0), At(k + 1, 1), At(k, 1)))
+            For Each t As Double In {0, 1}
+                Dim a = At(k, t), b = At(k + 1, t)
+                r.Add(New cGMLine(a.X, a.Y, a.Z, b.X, b.Y, b.Z, ""))
+            Next
+        Next
+        Return r
+    End Function
+End Module
