@@ -19,8 +19,9 @@ Public Class cCableStayedBridgeTwoTowrs
 
     ''' <summary>
     ''' Rebuilds the parts. Stays toward the bridge ends lie in inEndPlanes, those toward mid-span in
-    ''' inMidPlanes; Harp spaces the pylon anchors up the top half of the pylon, Fan puts them all
-    ''' at the top.
+    ''' inMidPlanes; Harp spaces the pylon anchors up the top half of the pylon and the deck anchors
+    ''' over the outer half of the reach, so the stays of a side are parallel; Fan puts them all at
+    ''' the top and spreads the deck anchors over the whole reach.
     ''' </summary>
     Public Overrides Function InitializeDefaultTemplate(ByVal inType As BridgeTemplateTypes, ByVal inCablePattern As StayCablePatternTypes, ByVal inEndPlanes As StayCablePlanes, ByVal inMidPlanes As StayCablePlanes) As Boolean
         Parts.Clear()
@@ -35,10 +36,11 @@ Public Class cCableStayedBridgeTwoTowrs
             For Each side In sides
                 For Each y As Double In side.Planes
                     For i As Integer = 1 To StaysPerSide
-                        Dim topZ As Double = If(inCablePattern = StayCablePatternTypes.Fan, PylonHeight, PylonHeight / 2 * (1 + i / StaysPerSide))
+                        Dim t As Double = If(inCablePattern = StayCablePatternTypes.Fan, i / StaysPerSide, (1 + i / StaysPerSide) / 2)
+                        Dim topZ As Double = If(inCablePattern = StayCablePatternTypes.Fan, PylonHeight, PylonHeight * t)
                         Parts.Add(New cBridgeStayCable With {.Name = "Stay" & Parts.Count,
                             .PylonAnchor = New sPoint3D(towerX, y, topZ),
-                            .DeckAnchor = New sPoint3D(towerX + side.Dir * side.Reach * i / StaysPerSide, y, 0)})
+                            .DeckAnchor = New sPoint3D(towerX + side.Dir * side.Reach * t, y, 0)})
                     Next
                 Next
             Next

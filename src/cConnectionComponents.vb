@@ -63,7 +63,7 @@ Public Class cConnectionPipeRectPlate
     Protected Overrides Function GetLocalMesh() As cGMEntities
         Dim r As New cGMEntities
         Dim aRing As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial)
-        Loft(r, aRing, RectangleAt(aRing, PlateWidth, PlateLength), m_MaxMeshSizeAve, PlateThickness)
+        Loft(r, RectangleAt(aRing, PlateWidth, PlateLength), aRing, m_MaxMeshSizeAve, PlateThickness)
         SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness))
         Return r
     End Function
@@ -126,7 +126,7 @@ Public Class cConnectionPipeCirclePlate
     Protected Overrides Function GetLocalMesh() As cGMEntities
         Dim r As New cGMEntities
         Dim aRing As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial)
-        Loft(r, aRing, CircleRing(New sPoint3D, ZDir, PlateDiameter, m_NumMeshRadial), m_MaxMeshSizeAve, PlateThickness)
+        Loft(r, CircleRing(New sPoint3D, ZDir, PlateDiameter, m_NumMeshRadial), aRing, m_MaxMeshSizeAve, PlateThickness)
         SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing, ZDir, PipeLength, m_MeshSizeLong, Thickness))
         Return r
     End Function
@@ -190,9 +190,11 @@ Public Class cConnectionPipePipe2
     Protected Overrides Function GetLocalMesh() As cGMEntities
         Dim r As New cGMEntities
         Dim aJoint As New sPoint3D(Length1, 0, 0)
-        Dim aRing1 As List(Of sPoint3D) = CircleRing(aJoint, XDir, Diameter1, m_NumMeshRadial), aRing2 As List(Of sPoint3D) = CircleRing(aJoint, XDir, Diameter2, m_NumMeshRadial)
+        ' Both pipes are swept along +X, from the origin to the joint and on, so both walls face outward.
+        Dim aStart As List(Of sPoint3D) = CircleRing(New sPoint3D, XDir, Diameter1, m_NumMeshRadial)
+        Dim aRing1 As List(Of sPoint3D) = SweepStraight(r, aStart, XDir, Length1, m_MeshSizeLong, Thickness), aRing2 As List(Of sPoint3D) = CircleRing(aJoint, XDir, Diameter2, m_NumMeshRadial)
         Loft(r, aRing2, aRing1, m_MaxMeshSizeAve, Thickness)
-        SetEndPlanes(m_EndPlanes, SweepStraight(r, aRing1, XDir.Times(-1), Length1, m_MeshSizeLong, Thickness), SweepStraight(r, aRing2, XDir, Length2, m_MeshSizeLong, Thickness))
+        SetEndPlanes(m_EndPlanes, aStart, SweepStraight(r, aRing2, XDir, Length2, m_MeshSizeLong, Thickness))
         Return r
     End Function
 

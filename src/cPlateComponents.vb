@@ -114,7 +114,7 @@ Public Class cPlateRectangleHoleCircle
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aHole As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, HoleDiameter, m_NumMeshRadial)
-        Loft(r, aHole, RectangleAt(aHole, Width, Length), m_MaxMeshSizeAve, Thickness)
+        Loft(r, RectangleAt(aHole, Width, Length), aHole, m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 
@@ -177,7 +177,7 @@ Public Class cPlateRectangleHoleRectangle
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aRays As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, 1, m_NumMeshRadial)
-        Loft(r, RectangleAt(aRays, HoleWidth, HoleLength), RectangleAt(aRays, Width, Length), m_MaxMeshSizeAve, Thickness)
+        Loft(r, RectangleAt(aRays, Width, Length), RectangleAt(aRays, HoleWidth, HoleLength), m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 
@@ -242,7 +242,7 @@ Public Class cPlateCircle
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(cs(m - k), h, 0)) : Next
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(-h, cs(m - k), 0)) : Next
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(cs(k), -h, 0)) : Next
-        Loft(r, aSquare, aSquare.Select(Function(p) p.Unit().Times(Diameter / 2)).ToList, m_MaxMeshSizeAve, Thickness)
+        Loft(r, aSquare.Select(Function(p) p.Unit().Times(Diameter / 2)).ToList, aSquare, m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 
@@ -298,7 +298,7 @@ Public Class cPlateCircleHoleCircle
     Protected Overrides Function GetLocalMesh() As cGMEntities
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
-        Loft(r, CircleRing(New sPoint3D, ZDir, HoleDiameter, m_NumMeshRadial), CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial), m_MaxMeshSizeAve, Thickness)
+        Loft(r, CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial), CircleRing(New sPoint3D, ZDir, HoleDiameter, m_NumMeshRadial), m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 
@@ -358,7 +358,7 @@ Public Class cPlateCircleHoleRectangle
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim aCircle As List(Of sPoint3D) = CircleRing(New sPoint3D, ZDir, Diameter, m_NumMeshRadial)
-        Loft(r, RectangleAt(aCircle, HoleWidth, HoleLength), aCircle, m_MaxMeshSizeAve, Thickness)
+        Loft(r, aCircle, RectangleAt(aCircle, HoleWidth, HoleLength), m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 

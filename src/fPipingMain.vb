@@ -557,7 +557,7 @@ Public Class fPipingMain
             myDispSet.ViewSetting.SetView(bounds)
             myDispSet.ViewSetting.SetView3D(cModelViewSetting.eViewProjectionTypes.Perspective)
             '
-            UpdateModelAndView(False)
+            UpdateModelAndView(True)
             m_ComponentBackup = Nothing
             UpdateEditButtons()
             '

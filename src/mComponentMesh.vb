@@ -59,7 +59,11 @@ Friend Module mComponentMesh
         Return Math.Max(1, CInt(Math.Ceiling(inLength / inSize)))
     End Function
 
-    ''' <summary>One quad between each pair of neighbouring points of two rings of equal count (the rings close).</summary>
+    ''' <summary>
+    ''' One quad between each pair of neighbouring points of two rings of equal count (the rings close).
+    ''' It faces along (next point - point) x (inRing2 - inRing1): outward where a ring counter-clockwise
+    ''' about its normal is swept along it, +Z where inRing1 is the outer of two such loops about +Z.
+    ''' </summary>
     Friend Sub AddQuads(ByVal inMesh As cGMEntities, ByVal inRing1 As List(Of sPoint3D), ByVal inRing2 As List(Of sPoint3D), ByVal inThickness As Double)
         Dim n As Integer = inRing1.Count
         For i As Integer = 0 To n - 1

@@ -1,3 +1,5 @@
+Imports ZENLELIX.ZENLELIXCommon
+
 Friend Module mProgramMain
 
     ''' <summary>
@@ -16,11 +18,24 @@ Friend Module mProgramMain
             Return
         End If
         Dim f As New fPipingMain
+        ' Without a code the units are those the new instance starts in: 3, kip_in_F.
+        Dim units As Integer = 3
         If args.Length = 3 Then
             f.ProcessProgramName = args(0)
             f.ProcessID = args(1)
             f.SAP2000DataBaseUnits = CInt(args(2))
+            units = f.SAP2000DataBaseUnits
         End If
+        ' The units of the database-units codes 1 to 16 (lb_in_F, lb_ft_F, kip_in_F, ... Ton_cm_C).
+        Dim lengths() As cUnits.eLength = {cUnits.eLength.inch, cUnits.eLength.ft, cUnits.eLength.inch, cUnits.eLength.ft,
+                                           cUnits.eLength.mm, cUnits.eLength.m, cUnits.eLength.mm, cUnits.eLength.m, cUnits.eLength.mm, cUnits.eLength.m,
+                                           cUnits.eLength.mm, cUnits.eLength.m, cUnits.eLength.cm, cUnits.eLength.cm, cUnits.eLength.cm, cUnits.eLength.cm}
+        Dim forces() As cUnits.eForce = {cUnits.eForce.lb, cUnits.eForce.lb, cUnits.eForce.kip, cUnits.eForce.kip,
+                                         cUnits.eForce.kN, cUnits.eForce.kN, cUnits.eForce.kgf, cUnits.eForce.kgf, cUnits.eForce.N, cUnits.eForce.N,
+                                         cUnits.eForce.tonf, cUnits.eForce.tonf, cUnits.eForce.kN, cUnits.eForce.kgf, cUnits.eForce.N, cUnits.eForce.tonf}
+        f.LengthUnit = lengths(units - 1)
+        f.ForceUnit = forces(units - 1)
+        If units <= 4 Then f.TempratureUnit = cUnits.eTemperature.F Else f.TempratureUnit = cUnits.eTemperature.C
         Application.Run(f)
     End Sub
 

@@ -8,6 +8,8 @@ Module Example
         Dim combo As New ELLAZOComboBox With {.Left = 10, .Top = 40}
         combo.Items.AddRange({"Pipes", "Tubes", "Plates"})
         combo.Text = "Pipes"
+        ' Setting the first text counts as an edit; the example starts untouched.
+        combo.Edited = False
         Dim f As New Form With {.Text = "ELLAZO controls"}
         f.Controls.AddRange({number, combo})
         AddHandler f.FormClosed, Sub() Console.WriteLine("number Edited={0}, combo Edited={1}", number.Edited, combo.Edited)

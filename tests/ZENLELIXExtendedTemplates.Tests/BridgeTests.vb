@@ -28,14 +28,17 @@ Public Class BridgeTests
     End Sub
 
     <Fact>
-    Public Sub HarpTemplateSpacesAnchorsUpTheTopHalfOfOnePylonPerTower()
+    Public Sub HarpTemplateSpacesAnchorsUpTheTopHalfOfOnePylonPerTowerAndKeepsEachSidesStaysParallel()
         Dim b = Bridge(StayCablePatternTypes.Harp, StayCablePlanes.Single)
         Assert.Equal(2, b.Parts.OfType(Of cBridgePylon)().Count())
-        Dim stays = b.Parts.OfType(Of cBridgeStayCable)().Where(Function(s) s.PylonAnchor.X = 250 AndAlso s.DeckAnchor.X < 250).OrderBy(Function(s) s.PylonAnchor.Z).ToList()
-        Assert.Equal(8, stays.Count)
-        For i = 0 To 7
-            Assert.Equal(75 + 75 * (i + 1) / 8, stays(i).PylonAnchor.Z, 9)
-            Assert.Equal(250 - 250 * (i + 1) / 8, stays(i).DeckAnchor.X, 9)
+        ' The first tower's outer side reaches the deck end (250), its inner side mid-span (300).
+        For Each reach In {-250.0, 300.0}
+            Dim stays = b.Parts.OfType(Of cBridgeStayCable)().Where(Function(s) s.PylonAnchor.X = 250 AndAlso Math.Sign(s.DeckAnchor.X - 250) = Math.Sign(reach)).OrderBy(Function(s) s.PylonAnchor.Z).ToList()
+            Assert.Equal(8, stays.Count)
+            For i = 0 To 7
+                Assert.Equal(75 + 75 * (i + 1) / 8, stays(i).PylonAnchor.Z, 9)
+                Assert.Equal(150 / Math.Abs(reach), stays(i).PylonAnchor.Z / Math.Abs(stays(i).DeckAnchor.X - 250), 9)
+            Next
         Next
     End Sub
 

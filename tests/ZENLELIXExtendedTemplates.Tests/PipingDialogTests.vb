@@ -1,10 +1,14 @@
 Public Class PipingDialogTests
 
-    ' The (corner count, points) parts the renderer was handed: 3 for triangles, 2 for lines.
-    Private Shared Function RendererCorners(ByVal f As fPipingMain) As Integer()
+    ' The parts the renderer was handed: (vertices per primitive, 3 for triangles and 2 for lines; points; colours).
+    Private Shared Function RendererParts(ByVal f As fPipingMain) As Object()
         Dim sys = CType(GetType(fPipingMain).GetField("sys", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), ZENLELIX.ZENLELIXCommon.DX11.System.System)
         Dim parts = CType(GetType(ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics).GetField("Parts", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(sys.Graphics), IEnumerable)
-        Return parts.Cast(Of Object).Select(Function(p) CInt(p.GetType().GetField("Item1").GetValue(p))).ToArray()
+        Return parts.Cast(Of Object).ToArray()
+    End Function
+
+    Private Shared Function RendererPointCount(ByVal f As fPipingMain) As Integer
+        Return RendererParts(f).Sum(Function(p) CType(p.GetType().GetField("Item2").GetValue(p), Array).Length)
     End Function
 
     <Fact>
@@ -29,7 +33,7 @@ Public Class PipingDialogTests
             DefineAndAdd(f, 0, 0)
             Assert.Equal("PipeStraight1", f.lstMain.Items(0).ToString())
             Assert.Same(f.lstMain.Items(0), ModelOf(f).Components(0))
-            Dim corners = RendererCorners(f)
+            Dim corners = RendererParts(f).Select(Function(p) CInt(p.GetType().GetField("Item1").GetValue(p)))
             Assert.Contains(3, corners)
             Assert.Contains(2, corners)
         End Using
@@ -39,8 +43,10 @@ Public Class PipingDialogTests
     Public Sub CopyModifyDeleteAndUndoKeepListAndModelInStep()
         Using f = ShowDialogForm()
             DefineAndAdd(f, 0, 0)
+            Dim shown = RendererPointCount(f)
             Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) e.Component.Name = "Copy")
             f.btnAddCopy.PerformClick()
+            Assert.True(RendererPointCount(f) > shown)
             f.lstMain.SelectedIndex = 0
             Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) e.Component.Name = "Changed")
             f.btnModify.PerformClick()

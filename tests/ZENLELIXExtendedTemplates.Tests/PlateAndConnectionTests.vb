@@ -19,11 +19,14 @@ Public Class PlateAndConnectionTests
         Return String.Format("{0:R} {1:R} {2:R}", p.X, p.Y, p.Z)
     End Function
 
-    ' Half the cross product of the diagonals: the area of a flat quad.
+    ' The cross product of the diagonals: the way the quad faces by its corner order (the analysis
+    ' program's local axis 3), twice its area long.
+    Private Shared Function Normal(ByVal q As cGMPolygon) As sPoint3D
+        Return q.Points(3).Minus(q.Points(1)).Cross(q.Points(4).Minus(q.Points(2)))
+    End Function
+
     Private Shared Function Area(ByVal q As cGMPolygon) As Double
-        Dim a As sPoint3D = q.Points(1), b As sPoint3D = q.Points(2), c As sPoint3D = q.Points(3), d As sPoint3D = q.Points(4)
-        Dim u As New sPoint3D(c.X - a.X, c.Y - a.Y, c.Z - a.Z), v As New sPoint3D(d.X - b.X, d.Y - b.Y, d.Z - b.Z)
-        Return Math.Sqrt((u.Y * v.Z - u.Z * v.Y) ^ 2 + (u.Z * v.X - u.X * v.Z) ^ 2 + (u.X * v.Y - u.Y * v.X) ^ 2) / 2
+        Return Normal(q).Length / 2
     End Function
 
     ' The distinct points of the quads chosen that lie on the circle of radius inR about the X axis (inAxisX) or the Z axis.
@@ -54,6 +57,23 @@ Public Class PlateAndConnectionTests
             Assert.Equal(24, pipe.Count)
             Assert.Equal(pipe, RingKeys(q.Where(Function(p) p.Thickness = 1), 6, False))
             Assert.Equal(36, c.EndMeshes.Single.Center.Z, 6)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PlateAreasFaceUpAndPipeWallsOutward()
+        For Each c As cTemplateComponent In {New cPlateRectangle, New cPlateRectangleHoleCircle, New cPlateRectangleHoleRectangle,
+                                             New cPlateCircle, New cPlateCircleHoleCircle, New cPlateCircleHoleRectangle,
+                                             New cConnectionPipeRectPlate, New cConnectionPipeCirclePlate}
+            For Each q As cGMPolygon In Quads(c)
+                Dim n As sPoint3D = Normal(q), m As sPoint3D = q.Points(1).Plus(q.Points(3)).Times(0.5)
+                If q.Points.Skip(1).All(Function(p) p.Z = 0) Then Assert.True(n.Z > 0) Else Assert.True(n.X * m.X + n.Y * m.Y > 0)
+            Next
+        Next
+        ' Pipe to pipe: both walls face away from the X axis; the joining plate faces back along the first pipe.
+        For Each q As cGMPolygon In Quads(New cConnectionPipePipe2)
+            Dim n As sPoint3D = Normal(q), m As sPoint3D = q.Points(1).Plus(q.Points(3)).Times(0.5)
+            If q.Points.Skip(1).All(Function(p) p.X = 36) Then Assert.True(n.X < 0) Else Assert.True(n.Y * m.Y + n.Z * m.Z > 0)
         Next
     End Sub
 

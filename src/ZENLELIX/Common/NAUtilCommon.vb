@@ -7,6 +7,7 @@ Namespace Global.ZENLELIX.NAUtil.Common
     Public Class cBaseObject
         Inherits ZENLELIXCommon.cModelNamed
 
+        <System.ComponentModel.Browsable(False)>
         Public Property Selected As Boolean
 
         Public Sub New()

@@ -29,6 +29,7 @@ Namespace Global.ZENLELIX.ZENLELIXCommon
         Inherits cModelBase
 
         Public Property Name As String = ""
+        <Browsable(False)>
         Public Property Alive As Boolean = True
 
         Protected Overrides Sub InitializeMeFrom(ByVal inValue As cModelBase)
