@@ -1,9 +1,12 @@
 Public Class PipingDialogTests
 
+    Private Shared Function Renderer(ByVal f As fPipingMain) As ZENLELIX.ZENLELIXCommon.DX11.System.System
+        Return CType(GetType(fPipingMain).GetField("sys", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), ZENLELIX.ZENLELIXCommon.DX11.System.System)
+    End Function
+
     ' The parts the renderer was handed: (vertices per primitive, 3 for triangles and 2 for lines; points; colours).
     Private Shared Function RendererParts(ByVal f As fPipingMain) As Object()
-        Dim sys = CType(GetType(fPipingMain).GetField("sys", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), ZENLELIX.ZENLELIXCommon.DX11.System.System)
-        Dim parts = CType(GetType(ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics).GetField("Parts", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(sys.Graphics), IEnumerable)
+        Dim parts = CType(GetType(ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics).GetField("Parts", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Renderer(f).Graphics), IEnumerable)
         Return parts.Cast(Of Object).ToArray()
     End Function
 
@@ -66,18 +69,81 @@ Public Class PipingDialogTests
         End Using
     End Sub
 
+    ' A left-button drag across the preview, as the mouse gives it.
+    Private Shared Sub Drag(ByVal f As fPipingMain)
+        Dim raise = Sub(name As String, x As Integer, y As Integer) GetType(Control).GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.picMain, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+        raise("OnMouseDown", 100, 100)
+        raise("OnMouseMove", 130, 110)
+        raise("OnMouseUp", 130, 110)
+    End Sub
+
     <Fact>
-    Public Sub OkExportsThePipesAreasAndAnEmptyListExportsNothing()
+    Public Sub PreviewToolbarZoomsRotatesPansAndRestoresTheFullView()
+        Using f = ShowDialogForm()
+            DefineAndAdd(f, 0, 0)
+            Dim eye = Function() Renderer(f).Graphics.Camera.GetPosition()
+            Dim focus = Function() Renderer(f).Graphics.Camera.GetFocus()
+            Dim eye0 = eye(), focus0 = focus(), dist0 = (eye0 - focus0).Length()
+            f.ToolZoomIn.PerformClick()
+            Assert.True((eye() - focus0).Length() < dist0 * 0.95)
+            f.ToolZoomOut.PerformClick()
+            Assert.Equal(dist0, (eye() - focus0).Length(), 2)
+
+            ' Pan moves eye and focus together; Rotate turns the eye about a fixed focus.
+            f.ToolPan.PerformClick()
+            Dim view = eye() - focus()
+            Drag(f)
+            Assert.NotEqual(focus0, focus())
+            Assert.True((eye() - focus() - view).Length() < 0.01)
+            f.ToolRotate.PerformClick()
+            Dim eye1 = eye(), focus1 = focus()
+            Drag(f)
+            Assert.Equal(focus1, focus())
+            Assert.True((eye() - eye1).Length() > 1)
+            Assert.Equal((eye1 - focus1).Length(), (eye() - focus1).Length(), 2)
+
+            f.ToolReset.PerformClick()
+            Assert.Equal(eye0, eye())
+            Assert.Equal(focus0, focus())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OkExportsTheLocatedAreasOnePropertyPerThicknessAndTheJointsAndAnEmptyListNothing()
         Using f = ShowDialogForm()
             Assert.Equal("", CaptureExport(Sub() f.btnOK.PerformClick()))
         End Using
         Using f = ShowDialogForm()
+            ' A straight pipe (12 wide, 60 along +X) and a copy of it 1 thick on the same ends.
             DefineAndAdd(f, 0, 0)
+            Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) CType(e.Component, cPipeStraight).Thickness = 1)
+            f.btnAddCopy.PerformClick()
+            ' Locate: a cancelled lift, then a quarter turn about Z and a move of 100 along X.
+            Answer(Of fLocateComponent)(DialogResult.Cancel, Sub(l) CType(l.pgMain.SelectedObject, cObjectTransformation).Dz = 50)
+            f.btnLocate.PerformClick()
+            Answer(Of fLocateComponent)(DialogResult.OK, Sub(l)
+                                                                 CType(l.pgMain.SelectedObject, cObjectTransformation).Rz = 90
+                                                                 CType(l.pgMain.SelectedObject, cObjectTransformation).Dx = 100
+                                                             End Sub)
+            f.btnLocate.PerformClick()
             Dim areas = ModelOf(f).Components(0).GetGeometricMesh().GetEntities(ZENLELIX.NAUtil.Gr3D.eGeomEntityTypes.Polygon_3D).Count
             Dim text = CaptureExport(Sub() f.btnOK.PerformClick())
             Assert.Contains("Asec1: shell type 1, material A992Fy50, angle 0, thickness 0.5", text)
+            Assert.Contains("Asec2: shell type 1, material A992Fy50, angle 0, thickness 1", text)
             Assert.Contains(areas & ": property Asec1", text)
-            Assert.DoesNotContain((areas + 1) & ": property", text)
+            Assert.Contains(2 * areas & ": property Asec2", text)
+            Assert.DoesNotContain((2 * areas + 1) & ": property", text)
+            ' The pipe now runs along +Y from 0 to 60 about the line x = 100, z = 0.
+            Dim lines = text.Split({Environment.NewLine}, StringSplitOptions.None)
+            Dim pts = lines.SkipWhile(Function(l) l <> "Points:").Skip(1).TakeWhile(Function(l) l <> "Areas:").Select(Function(l) l.Split(":"c)(1).Split(","c).Select(Function(v) Double.Parse(v, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToList()
+            Assert.All(pts, Sub(p) Assert.Equal(6, Math.Sqrt((p(0) - 100) ^ 2 + p(2) ^ 2), 6))
+            Assert.Equal(0, pts.Min(Function(p) p(1)), 6)
+            Assert.Equal(60, pts.Max(Function(p) p(1)), 6)
+            ' Both ends joined: one body constraint each, on the 24 points of the ring.
+            For Each c In {"C0", "C1"}
+                Dim joint = lines.Single(Function(l) l.StartsWith("  " & c & ": body True True True True True True, points "))
+                Assert.Equal(24, joint.Substring(joint.IndexOf("points")).Split(","c).Length)
+            Next
             Assert.Equal(DialogResult.OK, f.DialogResult)
         End Using
     End Sub
