@@ -28,19 +28,28 @@ Public Class cCableStayedBridgeTwoTowrs
         Parts.Add(New cBridgeDeck With {.Name = "Deck", .Length = 2 * SideSpan + MainSpan, .Width = DeckWidth, .Depth = DeckDepth})
         For Each towerX As Double In {SideSpan, SideSpan + MainSpan}
             ' The outer side reaches the deck end, the inner side mid-span.
-            Dim sides = {(Dir:=If(towerX = SideSpan, -1, 1), Reach:=SideSpan, Planes:=PlaneOffsets(inEndPlanes)),
-                         (Dir:=If(towerX = SideSpan, 1, -1), Reach:=MainSpan / 2, Planes:=PlaneOffsets(inMidPlanes))}
-            For Each y As Double In sides(0).Planes.Union(sides(1).Planes)
+            ' Side 0 is the outer side, side 1 the inner: direction along X, reach and plane offsets.
+            Dim dirs() As Integer = {If(towerX = SideSpan, -1, 1), If(towerX = SideSpan, 1, -1)}
+            Dim reaches() As Double = {SideSpan, MainSpan / 2}
+            Dim planes()() As Double = {PlaneOffsets(inEndPlanes), PlaneOffsets(inMidPlanes)}
+            ' One pylon at each distinct plane offset, the outer side's first.
+            Dim pylonYs As New List(Of Double)
+            For s As Integer = 0 To 1
+                For Each y As Double In planes(s)
+                    If Not pylonYs.Contains(y) Then pylonYs.Add(y)
+                Next
+            Next
+            For Each y As Double In pylonYs
                 Parts.Add(New cBridgePylon With {.Name = "Pylon" & Parts.Count, .X0 = towerX, .Y0 = y, .Width = PylonWidth, .Height = PylonHeight})
             Next
-            For Each side In sides
-                For Each y As Double In side.Planes
+            For s As Integer = 0 To 1
+                For Each y As Double In planes(s)
                     For i As Integer = 1 To StaysPerSide
                         Dim t As Double = If(inCablePattern = StayCablePatternTypes.Fan, i / StaysPerSide, (1 + i / StaysPerSide) / 2)
                         Dim topZ As Double = If(inCablePattern = StayCablePatternTypes.Fan, PylonHeight, PylonHeight * t)
                         Parts.Add(New cBridgeStayCable With {.Name = "Stay" & Parts.Count,
                             .PylonAnchor = New sPoint3D(towerX, y, topZ),
-                            .DeckAnchor = New sPoint3D(towerX + side.Dir * side.Reach * t, y, 0)})
+                            .DeckAnchor = New sPoint3D(towerX + dirs(s) * reaches(s) * t, y, 0)})
                     Next
                 Next
             Next
@@ -182,15 +191,22 @@ Friend Module mBridgeMesh
     ''' </summary>
     Function SweepSection(ByVal inOutline() As sPoint3D, ByVal inOrigin As sPoint3D, ByVal inU As sPoint3D, ByVal inV As sPoint3D, ByVal inRun As sPoint3D) As cGMEntities
         Dim r As New cGMEntities
-        Dim At = Function(k As Integer, t As Double) inOrigin.Plus(inU.Times(inOutline(k).X)).Plus(inV.Times(inOutline(k).Y)).Plus(inRun.Times(t))
         For k As Integer = 1 To inOutline.Length - 2
-            r.Add(New cGMTriangle(At(k, 0), At(k + 1, 0), At(k + 1, 1)))
-            r.Add(New cGMTriangle(At(k, 0), At(k + 1, 1), At(k, 1)))
+            ' Outline points k and k + 1 at the start (0) and the end (1) of the run.
+            Dim a0 As sPoint3D = SectionPoint(inOutline, k, inOrigin, inU, inV, inRun, 0), b0 As sPoint3D = SectionPoint(inOutline, k + 1, inOrigin, inU, inV, inRun, 0)
+            Dim a1 As sPoint3D = SectionPoint(inOutline, k, inOrigin, inU, inV, inRun, 1), b1 As sPoint3D = SectionPoint(inOutline, k + 1, inOrigin, inU, inV, inRun, 1)
+            r.Add(New cGMTriangle(a0, b0, b1))
+            r.Add(New cGMTriangle(a0, b1, a1))
             For Each t As Double In {0, 1}
-                Dim a = At(k, t), b = At(k + 1, t)
+                Dim a As sPoint3D = SectionPoint(inOutline, k, inOrigin, inU, inV, inRun, t), b As sPoint3D = SectionPoint(inOutline, k + 1, inOrigin, inU, inV, inRun, t)
                 r.Add(New cGMLine(a.X, a.Y, a.Z, b.X, b.Y, b.Z, ""))
             Next
         Next
         Return r
+    End Function
+
+    ''' <summary>Outline point inK of the section at inT (0 to 1) along the sweep.</summary>
+    Private Function SectionPoint(ByVal inOutline() As sPoint3D, ByVal inK As Integer, ByVal inOrigin As sPoint3D, ByVal inU As sPoint3D, ByVal inV As sPoint3D, ByVal inRun As sPoint3D, ByVal inT As Double) As sPoint3D
+        Return inOrigin.Plus(inU.Times(inOutline(inK).X)).Plus(inV.Times(inOutline(inK).Y)).Plus(inRun.Times(inT))
     End Function
 End Module

@@ -54,7 +54,10 @@ Public Class cPlateRectangle
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim nx As Integer = Parts(Width, m_MaxMeshSizeAve), ny As Integer = Parts(Length, m_MaxMeshSizeAve)
-        AddGrid(r, Enumerable.Range(0, nx + 1).Select(Function(k) Width * (k / nx - 0.5)).ToArray, Enumerable.Range(0, ny + 1).Select(Function(k) Length * (k / ny - 0.5)).ToArray, Thickness)
+        Dim xs(nx) As Double, ys(ny) As Double
+        For k As Integer = 0 To nx : xs(k) = Width * (k / nx - 0.5) : Next
+        For k As Integer = 0 To ny : ys(k) = Length * (k / ny - 0.5) : Next
+        AddGrid(r, xs, ys, Thickness)
         Return r
     End Function
 
@@ -233,7 +236,8 @@ Public Class cPlateCircle
         m_EndPlanes.Clear()
         Dim r As New cGMEntities
         Dim m As Integer = Parts(m_NumMeshRadial, 4), h As Double = Diameter / 4
-        Dim cs() As Double = Enumerable.Range(0, m + 1).Select(Function(k) If(2 * k = m, 0, h * Math.Tan(Math.PI / 4 * (2 * k / m - 1)))).ToArray
+        Dim cs(m) As Double
+        For k As Integer = 0 To m : cs(k) = If(2 * k = m, 0, h * Math.Tan(Math.PI / 4 * (2 * k / m - 1))) : Next
         cs(0) = -h : cs(m) = h
         AddGrid(r, cs, cs, Thickness)
         ' The square's boundary counter-clockwise: right, top, left and bottom sides.
@@ -242,7 +246,10 @@ Public Class cPlateCircle
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(cs(m - k), h, 0)) : Next
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(-h, cs(m - k), 0)) : Next
         For k As Integer = 0 To m - 1 : aSquare.Add(New sPoint3D(cs(k), -h, 0)) : Next
-        Loft(r, aSquare.Select(Function(p) p.Unit().Times(Diameter / 2)).ToList, aSquare, m_MaxMeshSizeAve, Thickness)
+        ' The circle at the same angles as the square's points.
+        Dim aCircle As New List(Of sPoint3D)
+        For Each p As sPoint3D In aSquare : aCircle.Add(p.Unit().Times(Diameter / 2)) : Next
+        Loft(r, aCircle, aSquare, m_MaxMeshSizeAve, Thickness)
         Return r
     End Function
 

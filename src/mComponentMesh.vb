@@ -77,7 +77,16 @@ Friend Module mComponentMesh
         Dim prev As List(Of sPoint3D) = inRing1
         For k As Integer = 1 To inRows
             Dim t As Double = k / inRows
-            Dim cur As List(Of sPoint3D) = If(k = inRows, inRing2, inRing1.Select(Function(p, i) p.Plus(inRing2(i).Minus(p).Times(t))).ToList)
+            Dim cur As List(Of sPoint3D)
+            If k = inRows Then
+                cur = inRing2
+            Else
+                cur = New List(Of sPoint3D)
+                For i As Integer = 0 To inRing1.Count - 1
+                    Dim p As sPoint3D = inRing1(i)
+                    cur.Add(p.Plus(inRing2(i).Minus(p).Times(t)))
+                Next
+            End If
             AddQuads(inMesh, prev, cur, inThickness)
             prev = cur
         Next
@@ -86,7 +95,10 @@ Friend Module mComponentMesh
     ''' <summary>Sweeps inRing inLength along inDir (ceil(length / inSizeLong) divisions) and returns the end ring.</summary>
     Friend Function SweepStraight(ByVal inMesh As cGMEntities, ByVal inRing As List(Of sPoint3D), ByVal inDir As sPoint3D, ByVal inLength As Double, ByVal inSizeLong As Double, ByVal inThickness As Double) As List(Of sPoint3D)
         Dim d As sPoint3D = inDir.Unit().Times(inLength)
-        Dim r As List(Of sPoint3D) = inRing.Select(Function(p) p.Plus(d)).ToList
+        Dim r As New List(Of sPoint3D)
+        For Each p As sPoint3D In inRing
+            r.Add(p.Plus(d))
+        Next
         AddRows(inMesh, inRing, r, Parts(inLength, inSizeLong), inThickness)
         Return r
     End Function
@@ -101,7 +113,10 @@ Friend Module mComponentMesh
         Dim prev As List(Of sPoint3D) = inRing
         For k As Integer = 1 To n
             Dim a As Double = inDegrees * k / n
-            Dim cur As List(Of sPoint3D) = inRing.Select(Function(p) p.Minus(inCenter).Rotated(eAxisDirections.Zaxis, a).Plus(inCenter)).ToList
+            Dim cur As New List(Of sPoint3D)
+            For Each p As sPoint3D In inRing
+                cur.Add(p.Minus(inCenter).Rotated(eAxisDirections.Zaxis, a).Plus(inCenter))
+            Next
             AddQuads(inMesh, prev, cur, inThickness)
             prev = cur
         Next
@@ -110,7 +125,11 @@ Friend Module mComponentMesh
 
     ''' <summary>Each point of inRing moved along inDir onto the plane through inPlanePoint normal to inPlaneNormal.</summary>
     Friend Function ProjectRing(ByVal inRing As List(Of sPoint3D), ByVal inDir As sPoint3D, ByVal inPlanePoint As sPoint3D, ByVal inPlaneNormal As sPoint3D) As List(Of sPoint3D)
-        Return inRing.Select(Function(p) p.Plus(inDir.Times(inPlanePoint.Minus(p).Dot(inPlaneNormal) / inDir.Dot(inPlaneNormal)))).ToList
+        Dim r As New List(Of sPoint3D)
+        For Each p As sPoint3D In inRing
+            r.Add(p.Plus(inDir.Times(inPlanePoint.Minus(p).Dot(inPlaneNormal) / inDir.Dot(inPlaneNormal))))
+        Next
+        Return r
     End Function
 
     ''' <summary>
@@ -124,7 +143,13 @@ Friend Module mComponentMesh
 
     ''' <summary>Quads between two closed loops of equal count in one plane: ceil(largest gap / inMaxSize) rows.</summary>
     Friend Sub Loft(ByVal inMesh As cGMEntities, ByVal inLoop1 As List(Of sPoint3D), ByVal inLoop2 As List(Of sPoint3D), ByVal inMaxSize As Double, ByVal inThickness As Double)
-        AddRows(inMesh, inLoop1, inLoop2, Parts(inLoop1.Select(Function(p, i) p.DistanceFromPoint(inLoop2(i))).Max, inMaxSize), inThickness)
+        ' The largest gap; NaN gaps count only when all the gaps are NaN.
+        Dim aGap As Double = inLoop1(0).DistanceFromPoint(inLoop2(0))
+        For i As Integer = 1 To inLoop1.Count - 1
+            Dim d As Double = inLoop1(i).DistanceFromPoint(inLoop2(i))
+            If d > aGap OrElse Double.IsNaN(aGap) Then aGap = d
+        Next
+        AddRows(inMesh, inLoop1, inLoop2, Parts(aGap, inMaxSize), inThickness)
     End Sub
 
     ''' <summary>
@@ -155,9 +180,22 @@ Friend Module mComponentMesh
     ''' replaces the point nearest to it, so the loop keeps the whole outline.
     ''' </summary>
     Friend Function RectangleAt(ByVal inRing As List(Of sPoint3D), ByVal inWidth As Double, ByVal inLength As Double) As List(Of sPoint3D)
-        Dim r As List(Of sPoint3D) = inRing.Select(Function(p) p.Times(Math.Min(inWidth / 2 / Math.Abs(p.X), inLength / 2 / Math.Abs(p.Y)))).ToList
+        Dim r As New List(Of sPoint3D)
+        For Each p As sPoint3D In inRing
+            r.Add(p.Times(Math.Min(inWidth / 2 / Math.Abs(p.X), inLength / 2 / Math.Abs(p.Y))))
+        Next
         For Each c As sPoint3D In {New sPoint3D(inWidth / 2, inLength / 2, 0), New sPoint3D(-inWidth / 2, inLength / 2, 0), New sPoint3D(-inWidth / 2, -inLength / 2, 0), New sPoint3D(inWidth / 2, -inLength / 2, 0)}
-            r(Enumerable.Range(0, r.Count).OrderBy(Function(i) r(i).DistanceFromPoint(c)).First) = c
+            ' The first of the points nearest to the corner.
+            Dim aNearest As Integer = 0
+            Dim aNearestDist As Double = r(0).DistanceFromPoint(c)
+            For i As Integer = 1 To r.Count - 1
+                Dim d As Double = r(i).DistanceFromPoint(c)
+                If d < aNearestDist Then
+                    aNearest = i
+                    aNearestDist = d
+                End If
+            Next
+            r(aNearest) = c
         Next
         Return r
     End Function

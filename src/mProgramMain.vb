@@ -13,7 +13,7 @@ Friend Module mProgramMain
             Dim b As New cCableStayedBridgeTwoTowrs
             b.InitializeDefaultTemplate(BridgeTemplateTypes.CableStayedTwoTowers, StayCablePatternTypes.Fan, StayCablePlanes.Double, StayCablePlanes.Double)
             Dim v As New fModelView With {.Bridge = b}
-            AddHandler v.Shown, Sub() Call New fParametricView With {.StartPosition = FormStartPosition.Manual, .Location = New Point(v.Right, v.Top)}.Show(v)
+            AddHandler v.Shown, AddressOf ShowSketchBeside
             Application.Run(v)
             Return
         End If
@@ -37,6 +37,15 @@ Friend Module mProgramMain
         f.ForceUnit = forces(units - 1)
         If units <= 4 Then f.TempratureUnit = cUnits.eTemperature.F Else f.TempratureUnit = cUnits.eTemperature.C
         Application.Run(f)
+    End Sub
+
+    ''' <summary>Shows the sketch of the parameters at the right of the bridge view (sender), owned by it.</summary>
+    Private Sub ShowSketchBeside(ByVal sender As Object, ByVal e As EventArgs)
+        Dim v As fModelView = CType(sender, fModelView)
+        Dim f As New fParametricView
+        f.StartPosition = FormStartPosition.Manual
+        f.Location = New Point(v.Right, v.Top)
+        f.Show(v)
     End Sub
 
 End Module
