@@ -143,11 +143,9 @@ Friend Module mComponentMesh
 
     ''' <summary>Quads between two closed loops of equal count in one plane: ceil(largest gap / inMaxSize) rows.</summary>
     Friend Sub Loft(ByVal inMesh As cGMEntities, ByVal inLoop1 As List(Of sPoint3D), ByVal inLoop2 As List(Of sPoint3D), ByVal inMaxSize As Double, ByVal inThickness As Double)
-        ' The largest gap; NaN gaps count only when all the gaps are NaN.
-        Dim aGap As Double = inLoop1(0).DistanceFromPoint(inLoop2(0))
-        For i As Integer = 1 To inLoop1.Count - 1
-            Dim d As Double = inLoop1(i).DistanceFromPoint(inLoop2(i))
-            If d > aGap OrElse Double.IsNaN(aGap) Then aGap = d
+        Dim aGap As Double = 0
+        For i As Integer = 0 To inLoop1.Count - 1
+            aGap = Math.Max(aGap, inLoop1(i).DistanceFromPoint(inLoop2(i)))
         Next
         AddRows(inMesh, inLoop1, inLoop2, Parts(aGap, inMaxSize), inThickness)
     End Sub

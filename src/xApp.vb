@@ -31,24 +31,15 @@ Friend Module xApp
     Public Function GetEnumDescriptionArray(ByVal t As Type) As String()
         Dim aValues As Array = [Enum].GetValues(t)
         Dim n As Integer = aValues.Length
-        ' Insertion sort on the Int64 value: a value moves only past larger ones, so equal values keep their order.
-        Dim vs(n - 1) As Object, keys(n - 1) As Long
+        Dim keys(n - 1) As Long
         For i As Integer = 0 To n - 1
-            Dim v As Object = aValues.GetValue(i)
-            Dim key As Long = Convert.ToInt64(v)
-            Dim j As Integer = i
-            While j > 0 AndAlso keys(j - 1) > key
-                vs(j) = vs(j - 1)
-                keys(j) = keys(j - 1)
-                j -= 1
-            End While
-            vs(j) = v
-            keys(j) = key
+            keys(i) = Convert.ToInt64(aValues.GetValue(i))
         Next
+        Array.Sort(keys, aValues)
         Dim r(n - 1) As String
         For i As Integer = 0 To n - 1
-            Dim a As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(t.GetField([Enum].GetName(t, vs(i))), GetType(System.ComponentModel.DescriptionAttribute)), System.ComponentModel.DescriptionAttribute)
-            If a Is Nothing Then r(i) = vs(i).ToString() Else r(i) = a.Description
+            Dim a As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(t.GetField([Enum].GetName(t, aValues.GetValue(i))), GetType(System.ComponentModel.DescriptionAttribute)), System.ComponentModel.DescriptionAttribute)
+            If a Is Nothing Then r(i) = aValues.GetValue(i).ToString() Else r(i) = a.Description
         Next
         Return r
     End Function
