@@ -12,45 +12,76 @@ Public Class cComponentEndPlane
     ''' <summary>Center is the mean of the ring points, which is the ring's centre for the circle and rectangle rings.</summary>
     Public Sub New(ByVal inRing As List(Of sPoint3D))
         Points = New List(Of sPoint3D)(inRing)
-        Center = New sPoint3D(Points.Average(Function(p) p.X), Points.Average(Function(p) p.Y), Points.Average(Function(p) p.Z))
+        If Points.Count = 0 Then Throw New InvalidOperationException("The ring has no points.")
+        Dim sx As Double = 0, sy As Double = 0, sz As Double = 0
+        For Each p As sPoint3D In Points
+            sx += p.X : sy += p.Y : sz += p.Z
+        Next
+        Center = New sPoint3D(sx / Points.Count, sy / Points.Count, sz / Points.Count)
     End Sub
 
     ''' <summary>
-    ''' Runs inTransform on a cGMEntities of point entities holding the centre and the points and
-    ''' reads them back, so the plane moves exactly as the mesh does.
+    ''' A cGMEntities of point entities holding the centre and the points. The transformations run
+    ''' the mesh's transformation on it and read them back with ReadBack, so the plane moves
+    ''' exactly as the mesh does.
     ''' </summary>
-    Private Sub Transform(ByVal inTransform As Action(Of cGMEntities))
+    Private Function GetPointEntities() As cGMEntities
         Dim aEnts As New cGMEntities
         aEnts.Add(New cGMPoint(Center))
-        Points.ForEach(Sub(p) aEnts.Add(New cGMPoint(p)))
-        inTransform(aEnts)
-        Center = CType(aEnts(1), cGMPoint).Pt
+        For Each p As sPoint3D In Points
+            aEnts.Add(New cGMPoint(p))
+        Next
+        Return aEnts
+    End Function
+
+    ''' <summary>Takes the centre and the points back from the entities GetPointEntities made.</summary>
+    Private Sub ReadBack(ByVal inEnts As cGMEntities)
+        Center = CType(inEnts(1), cGMPoint).Pt
         For i As Integer = 0 To Points.Count - 1
-            Points(i) = CType(aEnts(i + 2), cGMPoint).Pt
+            Points(i) = CType(inEnts(i + 2), cGMPoint).Pt
         Next
     End Sub
 
     Public Sub Scale(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double)
-        Transform(Sub(e) e.Scale(sx, sy, sz))
+        Dim aEnts As cGMEntities = GetPointEntities()
+        aEnts.Scale(sx, sy, sz)
+        ReadBack(aEnts)
     End Sub
 
     Public Sub MirrorAboutAxis(ByVal inPlane As eMirrorPlaneTypes, ByVal inReverseOrder As Boolean)
-        Transform(Sub(e) e.MirrorAboutAxis(inPlane, inReverseOrder))
+        Dim aEnts As cGMEntities = GetPointEntities()
+        aEnts.MirrorAboutAxis(inPlane, inReverseOrder)
+        ReadBack(aEnts)
     End Sub
 
     Public Sub Rotate(ByVal inAxis As eAxisDirections, ByVal inDegrees As Double)
-        Transform(Sub(e) e.Rotate(inAxis, inDegrees))
+        Dim aEnts As cGMEntities = GetPointEntities()
+        aEnts.Rotate(inAxis, inDegrees)
+        ReadBack(aEnts)
     End Sub
 
     Public Sub Move(ByVal dx As Double, ByVal dy As Double, ByVal dz As Double)
-        Transform(Sub(e) e.Move(dx, dy, dz))
+        Dim aEnts As cGMEntities = GetPointEntities()
+        aEnts.Move(dx, dy, dz)
+        ReadBack(aEnts)
     End Sub
 
     ''' <summary>Adds each point to inMesh as a point entity unless a point entity of the mesh lies within inTol of it.</summary>
     Public Sub AddPointsAtPlane(ByVal inMesh As cGMEntities, ByVal inTol As Double)
-        Dim aHave As List(Of sPoint3D) = inMesh.GetEntities(eGeomEntityTypes.Point_3D).Items.Skip(1).Select(Function(e) CType(e, cGMPoint).Pt).ToList
+        Dim aPointEnts As cGMEntities = inMesh.GetEntities(eGeomEntityTypes.Point_3D)
+        Dim aHave As New List(Of sPoint3D)
+        For i As Integer = 1 To aPointEnts.Count
+            aHave.Add(CType(aPointEnts(i), cGMPoint).Pt)
+        Next
         For Each p As sPoint3D In Points
-            If Not aHave.Any(Function(q) q.DistanceFromPoint(p) <= inTol) Then
+            Dim aNear As Boolean = False
+            For Each q As sPoint3D In aHave
+                If q.DistanceFromPoint(p) <= inTol Then
+                    aNear = True
+                    Exit For
+                End If
+            Next
+            If Not aNear Then
                 inMesh.Add(New cGMPoint(p))
                 aHave.Add(p)
             End If

@@ -12,7 +12,13 @@ Public Class cSapModel
 
     ''' <summary>The property of equal thickness, or a new one named Asec1, Asec2 and so on.</summary>
     Public Function AddToAreaProps(ByVal inThickness As Double, ByVal inMaterial As String) As cSAPAreaProp
-        Dim r As cSAPAreaProp = AreaProps.Find(Function(p) p.Thickness = inThickness)
+        Dim r As cSAPAreaProp = Nothing
+        For Each p As cSAPAreaProp In AreaProps
+            If p.Thickness = inThickness Then
+                r = p
+                Exit For
+            End If
+        Next
         If r Is Nothing Then
             r = New cSAPAreaProp(inThickness, inMaterial) With {.Name = "Asec" & (AreaProps.Count + 1)}
             AreaProps.Add(r)
@@ -66,24 +72,47 @@ Public Class cSAPConstraint
     ''' <summary>Adds the points that are not already within inTol of one of its points.</summary>
     Public Sub AddToPoints(ByVal inPoints As List(Of sPoint3D), ByVal inTol As Double)
         For Each p As sPoint3D In inPoints
-            If Not Points.Exists(Function(q) q.DistanceFromPoint(p) <= inTol) Then Points.Add(p)
+            Dim aNear As Boolean = False
+            For Each q As sPoint3D In Points
+                If q.DistanceFromPoint(p) <= inTol Then
+                    aNear = True
+                    Exit For
+                End If
+            Next
+            If Not aNear Then Points.Add(p)
         Next
     End Sub
 
     Public Sub MirrorAboutAxis(ByVal inPlane As eMirrorPlaneTypes, ByVal inReverseOrder As Boolean)
-        Points = Points.ConvertAll(Function(p) p.Mirrored(inPlane))
+        Dim r As New List(Of sPoint3D)(Points.Count)
+        For Each p As sPoint3D In Points
+            r.Add(p.Mirrored(inPlane))
+        Next
+        Points = r
     End Sub
 
     Public Sub Scale(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double)
-        Points = Points.ConvertAll(Function(p) p.Scaled(sx, sy, sz))
+        Dim r As New List(Of sPoint3D)(Points.Count)
+        For Each p As sPoint3D In Points
+            r.Add(p.Scaled(sx, sy, sz))
+        Next
+        Points = r
     End Sub
 
     Public Sub Rotate(ByVal inAxis As eAxisDirections, ByVal inDegrees As Double)
-        Points = Points.ConvertAll(Function(p) p.Rotated(inAxis, inDegrees))
+        Dim r As New List(Of sPoint3D)(Points.Count)
+        For Each p As sPoint3D In Points
+            r.Add(p.Rotated(inAxis, inDegrees))
+        Next
+        Points = r
     End Sub
 
     Public Sub Move(ByVal dx As Double, ByVal dy As Double, ByVal dz As Double)
-        Points = Points.ConvertAll(Function(p) p.Scaled(1, 1, 1, dx, dy, dz))
+        Dim r As New List(Of sPoint3D)(Points.Count)
+        For Each p As sPoint3D In Points
+            r.Add(p.Scaled(1, 1, 1, dx, dy, dz))
+        Next
+        Points = r
     End Sub
 End Class
 
@@ -95,10 +124,17 @@ Public Class cSAPShell
 
     ''' <summary>Draws the shell as triangles and edge lines in a model named parent|name.</summary>
     Function UpdateDisplay(ByVal inDx As cGraphicsDX, ByVal inDxModels As cGraphicsModelCollection, ByVal inParentID As String, ByVal inDispSetting As cDisplaySettings) As Boolean
-        Dim tPoly As New cGMPolygon(Name, Points.Skip(1).Take(NumberPoints).ToArray(), 0)
+        ' Points(1) to Points(NumberPoints), as many as there are, copied from slot 0 on
+        Dim tCount As Integer = Math.Max(0, Math.Min(NumberPoints, Points.Length - 1))
+        Dim tPts(tCount - 1) As sPoint3D
+        For i As Integer = 1 To tCount
+            tPts(i - 1) = Points(i)
+        Next
+        Dim tPoly As New cGMPolygon(Name, tPts, 0)
         Dim tTris As New cGMEntities
-        For Each t As cGMTriangle In tPoly.GetTriangles(True).Skip(1)
-            tTris.Add(t)
+        Dim tTriangles() As cGMTriangle = tPoly.GetTriangles(True)
+        For i As Integer = 1 To tTriangles.Length - 1
+            tTris.Add(tTriangles(i))
         Next
         Dim tDiso As cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(System.Drawing.Color.Gray, System.Drawing.Color.Red)
         Dim tMod As New cGraphicsModel(inParentID & "|" & Name, inDx.m_D3DDev)

@@ -15,6 +15,10 @@ Public Class cTemplateComponents
 
     ''' <summary>The number of components of the same type as inComponent.</summary>
     Public Function GetObjectCount(ByVal inComponent As cTemplateComponent) As Integer
-        Return Me.Where(Function(c) c.GetType() Is inComponent.GetType()).Count()
+        Dim n As Integer = 0
+        For Each c As cTemplateComponent In Me
+            If c.GetType() Is inComponent.GetType() Then n += 1
+        Next
+        Return n
     End Function
 End Class

@@ -2,22 +2,81 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
 
     ''' <summary>
     ''' Base of every mesh entity. The collection transforms an entity through MapPoints, which
-    ''' applies one function to its points and another to its normals.
+    ''' applies a cGMPointMap: its MapPoint to the entity's points and its MapNormal to the normals.
     ''' </summary>
     Public MustInherit Class cGMEntity
         Public Color As Integer
         Public ParentType As String = ""
 
         Friend MustOverride ReadOnly Property GeomType As eGeomEntityTypes
-        Friend MustOverride Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
+        Friend MustOverride Sub MapPoints(ByVal inMap As cGMPointMap)
         ''' <summary>Reverses the point order (the winding), where there is one.</summary>
         Friend Overridable Sub ReverseOrder()
         End Sub
 
         ''' <summary>Scales about the origin; normals follow the surface (cofactor rule) and stay unit.</summary>
         Public Sub Scale(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double)
-            MapPoints(Function(p) p.Scaled(sx, sy, sz), Function(n) n.Scaled(sy * sz, sx * sz, sx * sy).Unit())
+            MapPoints(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Scale, .X = sx, .Y = sy, .Z = sz})
         End Sub
+    End Class
+
+    ''' <summary>
+    ''' One transformation of the points and normals of an entity. Kind says which; X, Y, Z are the
+    ''' scale factors or the offsets of a move, and the other fields serve the kinds they name.
+    ''' </summary>
+    Friend Class cGMPointMap
+        Friend Enum eMapKinds
+            Scale
+            Move
+            Mirror
+            Rotate
+            Color
+            Bounds
+        End Enum
+
+        Friend Kind As eMapKinds
+        Friend X As Double, Y As Double, Z As Double
+        Friend Plane As eMirrorPlaneTypes
+        Friend Axis As eAxisDirections
+        Friend Degrees As Double
+        Friend Color As Integer
+        Friend Bounds As sBounds3D
+
+        ''' <summary>The point transformed; the Bounds kind keeps the point and grows Bounds by it.</summary>
+        Friend Function MapPoint(ByVal p As sPoint3D) As sPoint3D
+            Select Case Kind
+                Case eMapKinds.Scale
+                    Return p.Scaled(X, Y, Z)
+                Case eMapKinds.Move
+                    Return p.Scaled(1, 1, 1, X, Y, Z)
+                Case eMapKinds.Mirror
+                    Return p.Mirrored(Plane)
+                Case eMapKinds.Rotate
+                    Return p.Rotated(Axis, Degrees)
+                Case eMapKinds.Color
+                    Return New sPoint3D(p.X, p.Y, p.Z) With {.Color = Color}
+                Case Else
+                    Bounds.Grow(p)
+                    Return p
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' The normal transformed: a scale makes it follow the surface (cofactor rule) and stay
+        ''' unit; a move, a colour or a bounds keeps it.
+        ''' </summary>
+        Friend Function MapNormal(ByVal n As sPoint3D) As sPoint3D
+            Select Case Kind
+                Case eMapKinds.Scale
+                    Return n.Scaled(Y * Z, X * Z, X * Y).Unit()
+                Case eMapKinds.Mirror
+                    Return n.Mirrored(Plane)
+                Case eMapKinds.Rotate
+                    Return n.Rotated(Axis, Degrees)
+                Case Else
+                    Return n
+            End Select
+        End Function
     End Class
 
     Public Class cGMPoint
@@ -31,8 +90,8 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
                 Return eGeomEntityTypes.Point_3D
             End Get
         End Property
-        Friend Overrides Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
-            Pt = inPt(Pt)
+        Friend Overrides Sub MapPoints(ByVal inMap As cGMPointMap)
+            Pt = inMap.MapPoint(Pt)
         End Sub
     End Class
 
@@ -47,8 +106,8 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
                 Return eGeomEntityTypes.Line
             End Get
         End Property
-        Friend Overrides Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
-            Pt1 = inPt(Pt1) : Pt2 = inPt(Pt2)
+        Friend Overrides Sub MapPoints(ByVal inMap As cGMPointMap)
+            Pt1 = inMap.MapPoint(Pt1) : Pt2 = inMap.MapPoint(Pt2)
         End Sub
         Friend Overrides Sub ReverseOrder()
             Dim p As sPoint3D = Pt1 : Pt1 = Pt2 : Pt2 = p
@@ -81,9 +140,9 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
                 Return eGeomEntityTypes.Triangle
             End Get
         End Property
-        Friend Overrides Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
-            Pt1 = inPt(Pt1) : Pt2 = inPt(Pt2) : Pt3 = inPt(Pt3)
-            N1 = inN(N1) : N2 = inN(N2) : N3 = inN(N3)
+        Friend Overrides Sub MapPoints(ByVal inMap As cGMPointMap)
+            Pt1 = inMap.MapPoint(Pt1) : Pt2 = inMap.MapPoint(Pt2) : Pt3 = inMap.MapPoint(Pt3)
+            N1 = inMap.MapNormal(N1) : N2 = inMap.MapNormal(N2) : N3 = inMap.MapNormal(N3)
         End Sub
         Friend Overrides Sub ReverseOrder()
             Dim p As sPoint3D = Pt2 : Pt2 = Pt3 : Pt3 = p
@@ -136,9 +195,9 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
                 Return eGeomEntityTypes.Polygon_3D
             End Get
         End Property
-        Friend Overrides Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
+        Friend Overrides Sub MapPoints(ByVal inMap As cGMPointMap)
             For i As Integer = 1 To Points.Length - 1
-                Points(i) = inPt(Points(i))
+                Points(i) = inMap.MapPoint(Points(i))
             Next
         End Sub
         Friend Overrides Sub ReverseOrder()
@@ -158,8 +217,8 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
                 Return eGeomEntityTypes.eText
             End Get
         End Property
-        Friend Overrides Sub MapPoints(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
-            Pt1 = inPt(Pt1) : Pt2 = inPt(Pt2)
+        Friend Overrides Sub MapPoints(ByVal inMap As cGMPointMap)
+            Pt1 = inMap.MapPoint(Pt1) : Pt2 = inMap.MapPoint(Pt2)
         End Sub
     End Class
 
@@ -196,56 +255,62 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
             m_Items.Add(inEntity)
         End Sub
         Public Sub Add(ByVal inEntities As cGMEntities)
-            m_Items.AddRange(inEntities.m_Items.Skip(1))
+            For i As Integer = 1 To inEntities.Count
+                m_Items.Add(inEntities.m_Items(i))
+            Next
         End Sub
 
         ''' <summary>A new collection holding the entities of that kind (the same objects).</summary>
         Public Function GetEntities(ByVal inType As eGeomEntityTypes) As cGMEntities
             Dim r As New cGMEntities
-            r.m_Items.AddRange(m_Items.Skip(1).Where(Function(e) e.GeomType = inType))
+            For i As Integer = 1 To Count
+                If m_Items(i).GeomType = inType Then r.m_Items.Add(m_Items(i))
+            Next
             Return r
         End Function
 
         ''' <summary>Colours every entity and every point of it.</summary>
         Public Sub AssignColor(ByVal inColor As Integer)
-            DoAll(Sub(e) e.Color = inColor)
-            MapAll(Function(p) New sPoint3D(p.X, p.Y, p.Z) With {.Color = inColor}, Function(n) n)
+            For i As Integer = 1 To Count
+                m_Items(i).Color = inColor
+            Next
+            MapAll(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Color, .Color = inColor})
         End Sub
 
         ''' <summary>Reflects points and normals; inReverseOrder also reverses each winding so it agrees with the reflected normals.</summary>
         Public Sub MirrorAboutAxis(ByVal inPlane As eMirrorPlaneTypes, ByVal inReverseOrder As Boolean)
-            MapAll(Function(p) p.Mirrored(inPlane), Function(n) n.Mirrored(inPlane))
-            If inReverseOrder Then DoAll(Sub(e) e.ReverseOrder())
+            MapAll(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Mirror, .Plane = inPlane})
+            If inReverseOrder Then
+                For i As Integer = 1 To Count
+                    m_Items(i).ReverseOrder()
+                Next
+            End If
         End Sub
 
         Public Sub Scale(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double)
-            DoAll(Sub(e) e.Scale(sx, sy, sz))
+            For i As Integer = 1 To Count
+                m_Items(i).Scale(sx, sy, sz)
+            Next
         End Sub
 
         ''' <summary>Turns points and normals by inDegrees about the global axis.</summary>
         Public Sub Rotate(ByVal inAxis As eAxisDirections, ByVal inDegrees As Double)
-            MapAll(Function(p) p.Rotated(inAxis, inDegrees), Function(n) n.Rotated(inAxis, inDegrees))
+            MapAll(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Rotate, .Axis = inAxis, .Degrees = inDegrees})
         End Sub
 
         Public Sub Move(ByVal dx As Double, ByVal dy As Double, ByVal dz As Double)
-            MapAll(Function(p) p.Scaled(1, 1, 1, dx, dy, dz), Function(n) n)
+            MapAll(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Move, .X = dx, .Y = dy, .Z = dz})
         End Sub
 
         ''' <summary>Grows inB by every point.</summary>
         Public Sub UpdateBounds(ByRef inB As sBounds3D)
-            Dim b As sBounds3D = inB
-            MapAll(Function(p)
-                       b.Grow(p)
-                       Return p
-                   End Function, Function(n) n)
+            MapAll(New cGMPointMap With {.Kind = cGMPointMap.eMapKinds.Bounds, .Bounds = inB})
         End Sub
 
-        Private Sub MapAll(ByVal inPt As Func(Of sPoint3D, sPoint3D), ByVal inN As Func(Of sPoint3D, sPoint3D))
-            DoAll(Sub(e) e.MapPoints(inPt, inN))
-        End Sub
-        Private Sub DoAll(ByVal inDo As Action(Of cGMEntity))
+        ''' <summary>Applies inMap to the points and normals of every entity.</summary>
+        Private Sub MapAll(ByVal inMap As cGMPointMap)
             For i As Integer = 1 To Count
-                inDo(m_Items(i))
+                m_Items(i).MapPoints(inMap)
             Next
         End Sub
     End Class
@@ -260,7 +325,7 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
         End Sub
         Public Sub GetCords(ByRef n As Integer, ByRef x() As Single, ByRef y() As Single, ByRef z() As Single)
             n = 3 * m_Tris.Count
-            Fill(Function(t) {t.Pt1, t.Pt2, t.Pt3}, x, y, z)
+            Fill(False, x, y, z)
         End Sub
         Public Sub GetFacets(ByRef n As Integer, ByRef f(,) As Integer)
             n = m_Tris.Count
@@ -270,14 +335,22 @@ Namespace Global.ZENLELIX.NAUtil.Gr3D
             Next
         End Sub
         Public Sub GetNormals(ByRef nx() As Single, ByRef ny() As Single, ByRef nz() As Single)
-            Fill(Function(t) {t.N1, t.N2, t.N3}, nx, ny, nz)
+            Fill(True, nx, ny, nz)
         End Sub
-        Private Sub Fill(ByVal inPts As Func(Of cGMTriangle, sPoint3D()), ByRef x() As Single, ByRef y() As Single, ByRef z() As Single)
+        ''' <summary>The three corners of each triangle in turn, or with inNormals its three normals.</summary>
+        Private Sub Fill(ByVal inNormals As Boolean, ByRef x() As Single, ByRef y() As Single, ByRef z() As Single)
             Dim n As Integer = 3 * m_Tris.Count
             ReDim x(n), y(n), z(n)
             n = 0
             For i As Integer = 1 To m_Tris.Count
-                For Each p As sPoint3D In inPts(m_Tris(i))
+                Dim t As cGMTriangle = CType(m_Tris(i), cGMTriangle)
+                Dim aPts() As sPoint3D
+                If inNormals Then
+                    aPts = New sPoint3D() {t.N1, t.N2, t.N3}
+                Else
+                    aPts = New sPoint3D() {t.Pt1, t.Pt2, t.Pt3}
+                End If
+                For Each p As sPoint3D In aPts
                     n += 1 : x(n) = CSng(p.X) : y(n) = CSng(p.Y) : z(n) = CSng(p.Z)
                 Next
             Next
