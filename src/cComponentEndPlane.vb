@@ -12,7 +12,6 @@ Public Class cComponentEndPlane
     ''' <summary>Center is the mean of the ring points, which is the ring's centre for the circle and rectangle rings.</summary>
     Public Sub New(ByVal inRing As List(Of sPoint3D))
         Points = New List(Of sPoint3D)(inRing)
-        If Points.Count = 0 Then Throw New InvalidOperationException("The ring has no points.")
         Dim sx As Double = 0, sy As Double = 0, sz As Double = 0
         For Each p As sPoint3D In Points
             sx += p.X : sy += p.Y : sz += p.Z

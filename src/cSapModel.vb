@@ -124,11 +124,10 @@ Public Class cSAPShell
 
     ''' <summary>Draws the shell as triangles and edge lines in a model named parent|name.</summary>
     Function UpdateDisplay(ByVal inDx As cGraphicsDX, ByVal inDxModels As cGraphicsModelCollection, ByVal inParentID As String, ByVal inDispSetting As cDisplaySettings) As Boolean
-        ' Points(1) to Points(NumberPoints), as many as there are, copied from slot 0 on
-        Dim tCount As Integer = Math.Max(0, Math.Min(NumberPoints, Points.Length - 1))
-        Dim tPts(tCount - 1) As sPoint3D
-        For i As Integer = 1 To tCount
-            tPts(i - 1) = Points(i)
+        ' Both arrays are 1-based: slot 0 stays empty.
+        Dim tPts(NumberPoints) As sPoint3D
+        For i As Integer = 1 To NumberPoints
+            tPts(i) = Points(i)
         Next
         Dim tPoly As New cGMPolygon(Name, tPts, 0)
         Dim tTris As New cGMEntities
