@@ -197,10 +197,8 @@ Friend Module mBridgeMesh
             Dim a1 As sPoint3D = SectionPoint(inOutline, k, inOrigin, inU, inV, inRun, 1), b1 As sPoint3D = SectionPoint(inOutline, k + 1, inOrigin, inU, inV, inRun, 1)
             r.Add(New cGMTriangle(a0, b0, b1))
             r.Add(New cGMTriangle(a0, b1, a1))
-            For Each t As Double In {0, 1}
-                Dim a As sPoint3D = SectionPoint(inOutline, k, inOrigin, inU, inV, inRun, t), b As sPoint3D = SectionPoint(inOutline, k + 1, inOrigin, inU, inV, inRun, t)
-                r.Add(New cGMLine(a.X, a.Y, a.Z, b.X, b.Y, b.Z, ""))
-            Next
+            r.Add(New cGMLine(a0.X, a0.Y, a0.Z, b0.X, b0.Y, b0.Z, ""))
+            r.Add(New cGMLine(a1.X, a1.Y, a1.Z, b1.X, b1.Y, b1.Z, ""))
         Next
         Return r
     End Function

@@ -84,35 +84,27 @@ Public Class cSAPConstraint
     End Sub
 
     Public Sub MirrorAboutAxis(ByVal inPlane As eMirrorPlaneTypes, ByVal inReverseOrder As Boolean)
-        Dim r As New List(Of sPoint3D)(Points.Count)
-        For Each p As sPoint3D In Points
-            r.Add(p.Mirrored(inPlane))
+        For i As Integer = 0 To Points.Count - 1
+            Points(i) = Points(i).Mirrored(inPlane)
         Next
-        Points = r
     End Sub
 
     Public Sub Scale(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double)
-        Dim r As New List(Of sPoint3D)(Points.Count)
-        For Each p As sPoint3D In Points
-            r.Add(p.Scaled(sx, sy, sz))
+        For i As Integer = 0 To Points.Count - 1
+            Points(i) = Points(i).Scaled(sx, sy, sz)
         Next
-        Points = r
     End Sub
 
     Public Sub Rotate(ByVal inAxis As eAxisDirections, ByVal inDegrees As Double)
-        Dim r As New List(Of sPoint3D)(Points.Count)
-        For Each p As sPoint3D In Points
-            r.Add(p.Rotated(inAxis, inDegrees))
+        For i As Integer = 0 To Points.Count - 1
+            Points(i) = Points(i).Rotated(inAxis, inDegrees)
         Next
-        Points = r
     End Sub
 
     Public Sub Move(ByVal dx As Double, ByVal dy As Double, ByVal dz As Double)
-        Dim r As New List(Of sPoint3D)(Points.Count)
-        For Each p As sPoint3D In Points
-            r.Add(p.Scaled(1, 1, 1, dx, dy, dz))
+        For i As Integer = 0 To Points.Count - 1
+            Points(i) = Points(i).Scaled(1, 1, 1, dx, dy, dz)
         Next
-        Points = r
     End Sub
 End Class
 
