@@ -362,11 +362,9 @@ Public Class cBridgeComponent
 
                 For Each aPt As NAUtil.Gr3D.cGMTriangle In aTriMesh.Items
                     If aPt Is Nothing = False Then
-                        ' ToArgb is negative for opaque colours because alpha 255 sets the sign
-                        ' bit. For example, opaque blue is -16776961 and is stored as 16776961.
-                        ' Math.Abs throws OverflowException for Int32.MinValue, which is black
-                        ' with alpha 128.
-                        aPt.Color = Math.Abs(aFillC32)
+                        ' Stored as an OLE colour (red in the low byte), the form the view's
+                        ' ConvertIntegerToColor decodes. For example, opaque blue is 16711680.
+                        aPt.Color = ColorTranslator.ToOle(aFillC)
                     End If
                 Next
 
@@ -414,9 +412,8 @@ Public Class cBridgeComponent
 
                 For Each aPt As NAUtil.Gr3D.cGMLine In aLineMesh.Items
                     If aPt Is Nothing = False Then
-                        ' Uses the same sign handling as GetTriangles, with the same overflow case
-                        ' for Int32.MinValue.
-                        aPt.Color = Math.Abs(aLineC32)
+                        ' Stored as an OLE colour, as in GetTriangles.
+                        aPt.Color = ColorTranslator.ToOle(aLineC)
                     End If
                 Next
 

@@ -422,7 +422,15 @@ Public Class cModelForSAP
 
     Public Sub New(ByVal value As cModelForSAP)
         MyBase.new
-        MyBase.Initialize()
+        Me.Initialize()
+        ' The copy takes the source's name and holds its frames, cables, shells and solids in its
+        ' own collections; grids and restraints are shared.
+        MyBase.InitializeMeFrom(value)
+        For i As Integer = 0 To value.Frames.Count - 1
+            mFrames.Add(value.Frames.Item(i))
+        Next
+        mCables.AddRange(value.Cables) : mShells.AddRange(value.Shells) : mSolids.AddRange(value.Solids)
+        mGrids = value.Grids : mRestraints = value.Restraints
     End Sub
 
     ''' <summary>

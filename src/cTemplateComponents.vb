@@ -73,7 +73,7 @@ Public Class cTemplateComponent
                 m_Image = Temp.m_Image
                 m_CloseEnds = Temp.m_CloseEnds
                 m_CloseHole = Temp.m_CloseHole
-                m_Transformation = Temp.m_Transformation
+                m_Transformation = Temp.m_Transformation.Clone
                 m_MaxMeshSizeAve = Temp.m_MaxMeshSizeAve
                 m_NumMeshRadial = Temp.m_NumMeshRadial
                 m_MeshSizeLong = Temp.m_MeshSizeLong
@@ -442,10 +442,9 @@ Public Class cTemplateComponent
 
                     For iCnt2 As Integer = 1 To (TempT.Count - 1)
                         If TempT(iCnt2).CheckNormalValid Then
-                            ' ToArgb is negative for any colour with alpha 128 or more,
-                            ' because alpha sits in the sign bit. Math.Abs keeps the stored
-                            ' value non-negative; opaque black, -16777216, becomes 16777216.
-                            TempT(iCnt2).Color = Math.Abs(fillColor)
+                            ' Stored as an OLE colour (red in the low byte), the form the
+                            ' preview's ConvertIntegerToColor decodes; opaque black is 0.
+                            TempT(iCnt2).Color = ColorTranslator.ToOle(objDispOpt.FillColor)
                             Triangles.Add(TempT(iCnt2))
                         End If
                     Next
@@ -501,7 +500,7 @@ Public Class cTemplateComponent
                     ' Every item in Lines must be a cGMLine or Nothing; any other type throws
                     ' InvalidCastException in the loop above. Nothing entries are skipped.
                     If tLine Is Nothing = False Then
-                        tLine.Color = Math.Abs(lineColor)
+                        tLine.Color = ColorTranslator.ToOle(objDispOpt.LineColor)
                     End If
                 Next
 

@@ -297,7 +297,7 @@ Public Class cTemplateModel
         For a = 0 To Components.Count - 1
 
             Dim aMeshes = Components.Item(a).GetGeometricMesh
-            If Not aMeshes Is Nothing Then
+            If Not aMeshes Is Nothing And CType(Components.Item(a), cModelNamed).Alive = True Then
 
                 Dim aPolygons = aMeshes.GetEntities(eGeomEntityTypes.CP_Polygon3D)
 

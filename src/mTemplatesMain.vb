@@ -81,10 +81,10 @@ Friend Module mTemplatesMain
         Dim I As Integer
         For I = 1 To nTri
             Dim tTri As cGMTriangle = tTris(I)
-            ' A triangle with a parent type is kept only when inParentID is found after its first
-            ' character. A triangle with an empty parent type is always kept.
+            ' A triangle with a parent type is kept only when inParentID is found anywhere in it.
+            ' A triangle with an empty parent type is always kept.
             If tTri.ParentType <> "" Then
-                If tTri.ParentType.IndexOf(inParentID) > 0 Then numTri += 1
+                If tTri.ParentType.IndexOf(inParentID) >= 0 Then numTri += 1
             Else
                 numTri += 1
             End If
@@ -103,7 +103,7 @@ Friend Module mTemplatesMain
         For I = 1 To nTri
             Dim tTri As cGMTriangle = tTris(I) : Dim uSe As Boolean = False
             If tTri.ParentType <> "" Then
-                If tTri.ParentType.IndexOf(inParentID) > 0 Then uSe = True Else uSe = False
+                If tTri.ParentType.IndexOf(inParentID) >= 0 Then uSe = True Else uSe = False
             Else
                 uSe = True
             End If
@@ -149,7 +149,7 @@ Friend Module mTemplatesMain
             Dim tTri As cGMTriangle = tTris(I)
             AddTrinagleToArrays(tTri, inClr, K1, tClr, tX, ty, tZ, tNX, tNy, tNz, inUsePointColor)
         Next I
-        AddTrianglesToDXModel(inMod, True, K1, tClr, tX, ty, tZ, tNX, tNy, tNz)
+        AddTrianglesToDXModel(inMod, inUseMetalic, K1 - 1, tClr, tX, ty, tZ, tNX, tNy, tNz)
     End Sub
     ''' <summary>
     ''' Unlike the mesh overload, a triangle with an empty parent type is skipped here.
@@ -165,13 +165,13 @@ Friend Module mTemplatesMain
         For I = 1 To tTris.Count
             Dim tTri As cGMTriangle = tTris(I)
             If tTri.ParentType <> "" Then
-                If tTri.ParentType.IndexOf(inParentID) > 0 Then
+                If tTri.ParentType.IndexOf(inParentID) >= 0 Then
                     AddTrinagleToArrays(tTri, inClr, K1, tClr, tX, ty, tZ, tNX, tNy, tNz, inUsePointColor)
                 End If
             End If
         Next I
         ' K1 is still 1 only when no triangle matched, and then nothing is sent to the model.
-        If K1 > 1 Then AddTrianglesToDXModel(inMod, True, K1, tClr, tX, ty, tZ, tNX, tNy, tNz)
+        If K1 > 1 Then AddTrianglesToDXModel(inMod, inUseMetalic, K1 - 1, tClr, tX, ty, tZ, tNX, tNy, tNz)
     End Sub
     Sub AddTrianglesToDXModel(ByVal inMod As cGraphicsModel, ByVal inUseMetalic As Boolean, ByVal inCount As Integer, ByRef tClr() As Integer, ByRef tX() As Single, ByRef ty() As Single, ByRef tz() As Single, ByRef tNX() As Single, ByRef tNy() As Single, ByRef tNz() As Single)
         inMod.Triangles.AddTriangles(inCount, tX, ty, tz, tNX, tNy, tNz, tClr)

@@ -73,7 +73,7 @@ Public Class xGraphicsSupport
       For N As Integer = 1 To tC
         tTri = CType(tTris.Item(N), cGMTriangle)
         If tTri.ParentType <> "" Then
-          If tTri.ParentType.IndexOf(inParentID) > 0 Then TCT += 1
+          If tTri.ParentType.IndexOf(inParentID) >= 0 Then TCT += 1
         Else
           TCT += 1
         End If
@@ -98,7 +98,7 @@ Public Class xGraphicsSupport
           If tTri.ParentType <> "" Then
             ' True here means the triangle is written. Triangles with an empty ParentType are
             ' always kept in this overload.
-            If tTri.ParentType.IndexOf(inParentID) > 0 Then SkipPt = True
+            If tTri.ParentType.IndexOf(inParentID) >= 0 Then SkipPt = True
           Else
             SkipPt = True
           End If
@@ -177,7 +177,7 @@ Public Class xGraphicsSupport
       AddTrinagleToArrays(m, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
     Next
 
-    AddTrianglesToDXModel(inMod, True, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz)
+    AddTrianglesToDXModel(inMod, inUseMetalic, K1 - 1, tClr, tX, ty, tZ, TNX, Tny, Tnz)
 
   End Sub
 
@@ -199,14 +199,14 @@ Public Class xGraphicsSupport
       m = CType(tTris.Item(N), cGMTriangle)
       ' Unlike the mesh overload, triangles with an empty ParentType are left out here.
       If m.ParentType <> "" Then
-        If m.ParentType.IndexOf(inParentID) > 0 Then
+        If m.ParentType.IndexOf(inParentID) >= 0 Then
           AddTrinagleToArrays(m, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
         End If
       End If
     Next
 
     ' If K1 is still 1, no triangle matched, so the model and its buffer are left untouched.
-    If K1 > 1 Then AddTrianglesToDXModel(inMod, True, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz)
+    If K1 > 1 Then AddTrianglesToDXModel(inMod, inUseMetalic, K1 - 1, tClr, tX, ty, tZ, TNX, Tny, Tnz)
 
   End Sub
 
@@ -437,10 +437,9 @@ Public Class xGraphicsSupport
 
     For N As Integer = 1 To inTxts.Count
       tTxt = DirectCast(inTxts.Item(N), cGMText)
-      ' Scaling comes first so Pt1 and Pt2 are in display units when they are read below.
-      tTxt.Scale(tFactor, tFactor, tFactor)
-      inMod.Texts.AddOneText(tTxt.Caption, CSng(tTxt.Pt1.X), CSng(tTxt.Pt1.Y), CSng(tTxt.Pt1.Z), _
-      CSng(tTxt.Pt2.X), CSng(tTxt.Pt2.Y), CSng(tTxt.Pt2.Z), tTxt.Size, tTxt.Color, tTxt.Align, 0, 0, 0, 0)
+      ' Pt1 and Pt2 are scaled to display units as they are read, leaving the texts unchanged.
+      inMod.Texts.AddOneText(tTxt.Caption, CSng(tTxt.Pt1.X * tFactor), CSng(tTxt.Pt1.Y * tFactor), CSng(tTxt.Pt1.Z * tFactor), _
+      CSng(tTxt.Pt2.X * tFactor), CSng(tTxt.Pt2.Y * tFactor), CSng(tTxt.Pt2.Z * tFactor), tTxt.Size, tTxt.Color, tTxt.Align, 0, 0, 0, 0)
     Next
 
   End Sub

@@ -60,6 +60,8 @@ Public Class BridgeTests
             Dim ds As New cDisplaySettingsPiping
             Assert.Contains((2, 2 * b.GetLines(ds).Count), sizes)
             Assert.Contains((3, 3 * b.GetTriangles(ds).Count), sizes)
+            ' In the solid view triangles and lines carry the display colour (blue) as the view decodes it.
+            Assert.All(b.GetTriangles(ds).Items.Skip(1).Concat(b.GetLines(ds).Items.Skip(1)), Sub(e) Assert.Equal(Color.Blue.ToArgb(), v.ConvertIntegerToColor(e.Color).ToArgb()))
         End Using
     End Sub
 

@@ -39,6 +39,10 @@ Public Class PipingDialogTests
             Dim corners = RendererParts(f).Select(Function(p) CInt(p.GetType().GetField("Item1").GetValue(p)))
             Assert.Contains(3, corners)
             Assert.Contains(2, corners)
+            ' The model lines are drawn in the line colour (black); the triangles carry the fill colour.
+            Dim lineColours = RendererParts(f).Where(Function(p) CInt(p.GetType().GetField("Item1").GetValue(p)) = 2).SelectMany(Function(p) CType(p.GetType().GetField("Item3").GetValue(p), Integer()))
+            Assert.All(lineColours, Sub(c) Assert.Equal(Color.Black.ToArgb(), c))
+            Assert.All(ModelOf(f).GetModelTriangles(New cDisplaySettingsPiping).Items.Skip(1), Sub(t) Assert.Equal(Color.SlateGray.ToArgb(), f.ConvertIntegerToColor(t.Color).ToArgb()))
         End Using
     End Sub
 
@@ -47,9 +51,13 @@ Public Class PipingDialogTests
         Using f = ShowDialogForm()
             DefineAndAdd(f, 0, 0)
             Dim shown = RendererPointCount(f)
-            Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) e.Component.Name = "Copy")
+            Answer(Of fObjectEditor)(DialogResult.OK, Sub(e)
+                                                          e.Component.Name = "Copy"
+                                                          e.Component.Transformation.Dx = 60
+                                                      End Sub)
             f.btnAddCopy.PerformClick()
             Assert.True(RendererPointCount(f) > shown)
+            Assert.Equal(0.0, ModelOf(f).Components(0).Transformation.Dx)
             f.lstMain.SelectedIndex = 0
             Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) e.Component.Name = "Changed")
             f.btnModify.PerformClick()

@@ -54,6 +54,10 @@ Public Class TemplateModelTests
         sap = m.GetSAPModel()
         Assert.Equal("Asec", sap.AreaProps.Single().Name)
         Assert.All(sap.Areas, Sub(a) Assert.Same(sap.AreaProps(0), a.AreaProp))
+        ' A component marked not alive is not exported.
+        m.Components(1).Alive = False
+        m.AutoAddAreaSections = True
+        Assert.Equal({0.5}, m.GetSAPModel().AreaProps.Select(Function(p) p.Thickness).ToArray())
     End Sub
 
 End Class
