@@ -40,9 +40,9 @@ Public Class ELLAZOTextBox
             If IsNumber Then
                 mValue = CType(Me.Text, Double)
             End If
-            MyBase.OnEnter(e)
 
         End If
+        MyBase.OnEnter(e)
 
     End Sub
 
@@ -86,10 +86,9 @@ Public Class ELLAZOTextBox
                     MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Me.Text = mValue.ToString()
             End If
-        Else
-            MyBase.OnLostFocus(e)
 
         End If
+        MyBase.OnLostFocus(e)
     End Sub
 
 End Class

@@ -71,9 +71,9 @@ Public Class cSAPPoint
     ''' </summary>
     Sub Transform(ByVal inMat As sMatrix)
         If W = 0 Then W = 1
-        Dim mX As Double = X * inMat.M11 + Y * inMat.M12 + Z * inMat.M13 + W * inMat.M41
-        Dim mY As Double = X * inMat.M21 + Y * inMat.M22 + Z * inMat.M23 + W * inMat.M42
-        Dim mZ As Double = X * inMat.M31 + Y * inMat.M32 + Z * inMat.M33 + W * inMat.M43
+        Dim mX As Double = X * inMat.M11 + Y * inMat.M21 + Z * inMat.M31 + W * inMat.M41
+        Dim mY As Double = X * inMat.M12 + Y * inMat.M22 + Z * inMat.M32 + W * inMat.M42
+        Dim mZ As Double = X * inMat.M13 + Y * inMat.M23 + Z * inMat.M33 + W * inMat.M43
         X = mX : Y = mY : Z = mZ
     End Sub
     Sub Move(ByVal inDx As Double, ByVal inDy As Double, ByVal inDz As Double)
@@ -135,7 +135,7 @@ End Class
         Pt1 = inPt1 : Pt2 = inPt2 : mStartXs = inStartXs : mEndXs = inEndXs
     End Sub
     Function IsNonPrismatic() As Boolean
-        If StartXs.Compare(Me, EndXs) = 0 Then Return False Else Return True
+        If StartXs.Compare(StartXs, EndXs) = 0 Then Return False Else Return True
     End Function
     Sub Transform(ByVal inMat As sMatrix)
         Pt1.Transform(inMat)

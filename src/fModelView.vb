@@ -474,6 +474,7 @@ Public Class fModelView
         ' A new system is only built when none exists or a renewal is requested, as ToolReset
         ' does. Otherwise the existing view is kept.
         If sys Is Nothing OrElse inRenewDx Then
+            If sys Is Nothing = False Then sys.Shutdown()
             sys = New ZENLELIX.ZENLELIXCommon.DX11.System.System
             Try
                 If InitializeSystem(sys) Then
@@ -1126,9 +1127,9 @@ Public Class fModelView
     ''' <remarks></remarks>
     Public Sub RefreshView(ByVal inRset As Boolean)
         If inRset Then
-            ' This calls UpdateModelAndView without renewal, so under DirectX 11 the existing
-            ' system is kept and just redrawn.
-            UpdateModelAndView()
+            ' This calls UpdateModelAndView with renewal, so under DirectX 11 a new system is built
+            ' from the current model and view.
+            UpdateModelAndView(True)
             If UseDirectX11Code Then
                 sys.RenderFrame()
             Else

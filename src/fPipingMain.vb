@@ -483,6 +483,8 @@ Public Class fPipingMain
             myDispSet.ViewSetting.SetView3D(cModelViewSetting.eViewProjectionTypes.Perspective)
             '
             UpdateModelAndView(False)
+            m_ComponentBackup = Nothing
+            UpdateEditButtons()
             ToolReset_Click(Nothing, Nothing)
             '
         End If
@@ -671,7 +673,7 @@ Public Class fPipingMain
     ''' </summary>
     Public Sub RefreshView(ByVal inRset As Boolean)
         If inRset = True Then
-            UpdateModelAndView()
+            UpdateModelAndView(True)
             If UseDirectX11Code = True Then
                 sys.RenderFrame()
             Else
@@ -723,6 +725,7 @@ Public Class fPipingMain
     Private Sub StartRenderedView(Optional ByVal inRenewDx As Boolean = False)
         Dim asyncSharders() As String = New String(0) {}
         If sys Is Nothing OrElse inRenewDx = True Then
+            If Not sys Is Nothing Then sys.Shutdown()
             sys = New ZENLELIX.ZENLELIXCommon.DX11.System.System
             Try
                 If InitializeSystem(sys) Then

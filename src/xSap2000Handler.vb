@@ -240,9 +240,9 @@ Public Class xSap2000Handler
                 PntsZ(pnt1 - 1) = myArea.Points(pnt1).Z * tLfact
             Next
 
-            For pnt1 = 0 To myArea.Points.Length - 1
+            For pnt1 = 0 To myArea.Points.Length - 2
                 Dim pnt2 As Integer = pnt1 + 1
-                If pnt2 > myArea.Points.Length - 1 Then pnt2 = 0
+                If pnt2 > myArea.Points.Length - 2 Then pnt2 = 0
 
                 nxtDist = Math.Sqrt((PntsX(pnt1) - PntsX(pnt2)) ^ 2 + (PntsY(pnt1) - PntsY(pnt2)) ^ 2 + (PntsZ(pnt1) - PntsZ(pnt2)) ^ 2)
                 If nxtDist < nxtTol Then nxtTol = nxtDist
@@ -287,9 +287,9 @@ Public Class xSap2000Handler
                 PntsZ(pnt1 - 1) = myArea.Points(pnt1).Z * tLfact
             Next
 
-            For pnt1 = 1 To myArea.NumberPoints
+            For pnt1 = 0 To myArea.NumberPoints - 1
                 Dim pnt2 As Integer = pnt1 + 1
-                If pnt2 > myArea.NumberPoints Then pnt2 = 1
+                If pnt2 > myArea.NumberPoints - 1 Then pnt2 = 0
 
                 nxtDist = Math.Sqrt((PntsX(pnt1) - PntsX(pnt2)) ^ 2 + (PntsY(pnt1) - PntsY(pnt2)) ^ 2 + (PntsZ(pnt1) - PntsZ(pnt2)) ^ 2)
                 If nxtDist < nxtTol Then nxtTol = nxtDist

@@ -49,17 +49,24 @@ Public Class BridgeTests
     End Sub
 
     <Fact>
-    Public Sub ModelViewHandsTheBridgeTrianglesAndLinesToTheRenderer()
+    Public Sub ModelViewHandsTheBridgeTrianglesAndLinesToTheRendererAndRefreshRenewsThem()
         Dim b = Bridge(StayCablePatternTypes.Fan, StayCablePlanes.Double)
         Using v As New fModelView With {.Bridge = b}
             v.Show()
             Application.DoEvents()
-            Dim sys = CType(GetType(fModelView).GetField("sys", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(v), ZENLELIX.ZENLELIXCommon.DX11.System.System)
-            Dim parts = CType(GetType(ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics).GetField("Parts", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(sys.Graphics), IEnumerable).Cast(Of Object).ToList()
-            Dim sizes = parts.Select(Function(p) (CInt(p.GetType().GetField("Item1").GetValue(p)), CType(p.GetType().GetField("Item2").GetValue(p), Array).Length)).ToList()
+            Dim sys = Function() CType(GetType(fModelView).GetField("sys", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(v), ZENLELIX.ZENLELIXCommon.DX11.System.System)
+            Dim sizes = Function() CType(GetType(ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics).GetField("Parts", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(sys().Graphics), IEnumerable).Cast(Of Object).Select(Function(p) (CInt(p.GetType().GetField("Item1").GetValue(p)), CType(p.GetType().GetField("Item2").GetValue(p), Array).Length)).ToList()
             Dim ds As New cDisplaySettingsPiping
-            Assert.Contains((2, 2 * b.GetLines(ds).Count), sizes)
-            Assert.Contains((3, 3 * b.GetTriangles(ds).Count), sizes)
+            Assert.Contains((2, 2 * b.GetLines(ds).Count), sizes())
+            Assert.Contains((3, 3 * b.GetTriangles(ds).Count), sizes())
+
+            ' Reset shuts the old renderer down; a refresh after a change shows the changed bridge.
+            Dim old = sys()
+            v.ToolReset.PerformClick()
+            Assert.False(old.Enabled)
+            b.InitializeDefaultTemplate(BridgeTemplateTypes.CableStayedTwoTowers, StayCablePatternTypes.Harp, StayCablePlanes.Single, StayCablePlanes.Single)
+            v.RefreshView(True)
+            Assert.Contains((2, 2 * b.GetLines(ds).Count), sizes())
         End Using
     End Sub
 

@@ -12,9 +12,13 @@ Public Class ELLAZOControlsTests
     End Function
 
     <Fact>
-    Public Sub NumberBoxKeepsTypedNumberAndFlagsOnlyARealChange()
-        Dim box As New ELLAZOTextBox With {.IsNumber = True, .Text = "12.5"}
+    Public Sub NumberBoxKeepsTypedNumberFlagsOnlyARealChangeAndRaisesEnterAndLostFocus()
+        ' Shown blank, as a new box is, and entered first.
+        Dim box As New ELLAZOTextBox With {.IsNumber = True}
         Dim other As TextBox = Nothing
+        Dim entered = 0, left = 0
+        AddHandler box.Enter, Sub() entered += 1
+        AddHandler box.LostFocus, Sub() left += 1
         Using f = ShowOnForm(box, other)
             box.Focus()
             box.Text = "-"
@@ -28,6 +32,7 @@ Public Class ELLAZOControlsTests
             box.Text = "-3.25"
             other.Focus()
             Assert.False(box.Edited)
+            Assert.Equal({2, 2}, {entered, left})
         End Using
     End Sub
 

@@ -66,6 +66,13 @@ Public Class PipingDialogTests
             Assert.Equal({"Changed", "Copy"}, names())
             Assert.Equal(names(), listed())
             Assert.Equal(0, f.lstMain.SelectedIndex)
+
+            ' A modify after a delete is not undone by Undo.
+            f.btnDelete.PerformClick()
+            Answer(Of fObjectEditor)(DialogResult.OK, Sub(e) e.Component.Name = "Modified")
+            f.btnModify.PerformClick()
+            f.btnUndo.PerformClick()
+            Assert.Equal({"Modified"}, names())
         End Using
     End Sub
 
@@ -102,9 +109,12 @@ Public Class PipingDialogTests
             Assert.True((eye() - eye1).Length() > 1)
             Assert.Equal((eye1 - focus1).Length(), (eye() - focus1).Length(), 2)
 
+            ' Reset builds a new renderer and shuts the old one down.
+            Dim old = Renderer(f)
             f.ToolReset.PerformClick()
             Assert.Equal(eye0, eye())
             Assert.Equal(focus0, focus())
+            Assert.False(old.Enabled)
         End Using
     End Sub
 
