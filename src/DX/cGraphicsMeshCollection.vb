@@ -49,12 +49,11 @@ Public Class cGraphicsMeshCollection
     End Property
 
     ''' <summary>
-    ''' Counts every mesh ever added, including removed ones, because the counter is never
-    ''' decremented. Size gives the number of meshes currently held.
+    ''' The number of meshes currently held, the same as Size. Removed meshes are not counted.
     ''' </summary>
     Public ReadOnly Property Count() As Integer
         Get
-            Count = m_CurrentIndex
+            Count = m_MeshIndex.Count
         End Get
     End Property
 
@@ -94,7 +93,7 @@ Public Class cGraphicsMeshCollection
             Const FVF = CustomVertex.PositionNormalColored.Format
             Dim Mesh As Mesh
 
-            Mesh = New Mesh(NumberVerts * 3, NumberVerts, MeshFlags.Managed, FVF, m_D3DDev)
+            Mesh = New Mesh(NumberFaces, NumberVerts, MeshFlags.Managed, FVF, m_D3DDev)
 
             Dim g As GraphicsStream
             ' The whole vertex buffer is locked and filled in order, so exactly NumberVerts
@@ -282,7 +281,7 @@ Public Class cGraphicsMeshCollection
         ymat = Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
         zmat = Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
 
-        Return Matrix.Translation(Ux, UY, Uz)
+        Return xmat * ymat * zmat * Matrix.Translation(Ux, UY, Uz)
     End Function
 
     ''' <summary>

@@ -107,7 +107,7 @@ Public Class cGraphicsModel
     ''' Children are searched only when none of this model's own lines, triangles, meshes or symbols
     ''' is hit. A local hit therefore hides nearer hits in child models.
     ''' </summary>
-    Public Function PerformHitTest(ByVal x As Int32, ByVal y As Int32, ByVal minDistance As Double) As Boolean
+    Public Function PerformHitTest(ByVal x As Int32, ByVal y As Int32, ByRef minDistance As Double) As Boolean
         Dim mindistLine As Double
         Dim mindistTriangle As Double
         Dim mindistmeshes As Double

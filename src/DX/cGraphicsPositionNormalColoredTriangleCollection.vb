@@ -220,7 +220,7 @@ Namespace DX
         m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 1)
         m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 2)
         m_StartingPointIndex.Remove(Index)
-        m_Selected.RemoveAt(Index)
+        m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index).Count())
         Return True
     End Function
 
@@ -233,7 +233,7 @@ Namespace DX
             m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 1)
             m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 2)
             m_StartingPointIndex.Remove(Index(i))
-            m_Selected.RemoveAt(Index(i))
+            m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index(i)).Count())
         Next i
 
 
@@ -270,13 +270,13 @@ Namespace DX
     Public Function PerformHitTest(ByVal x As Integer, ByVal y As Integer, ByRef minDistance As Double) As Boolean
 
         Dim bFound As Boolean = False
-        ' Vertex keys i, i+1 and i+2 are read directly, so this walk expects keys to run without
-        ' gaps from 0 in steps of three.
+        ' The vertices at positions i, i+1 and i+2 in key order are one triangle, so gaps left in
+        ' the keys by removals do not matter.
         For i As Integer = 0 To Me.m_GraphicsPositionNormalColoredVertices.Vertices.Count - 1 Step 3
             Dim v1, v2, v3 As CustomVertex.PositionNormalColored
-            v1 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i)
-            v2 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i + 1)
-            v3 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i + 2)
+            v1 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i).Value
+            v2 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i + 1).Value
+            v3 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i + 2).Value
             'Screen Co ordinates
             Dim x1, y1, x2, y2, x3, y3 As Single
             Dim z1, z2, z3 As Single
@@ -345,9 +345,9 @@ Namespace DX
 
         For i As Integer = 0 To Me.m_GraphicsPositionNormalColoredVertices.Vertices.Count - 1 Step 3
             Dim v1, v2, v3 As CustomVertex.PositionNormalColored
-            v1 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i)
-            v2 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i + 1)
-            v3 = Me.m_GraphicsPositionNormalColoredVertices.Vertices(i + 2)
+            v1 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i).Value
+            v2 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i + 1).Value
+            v3 = Me.m_GraphicsPositionNormalColoredVertices.Vertices.ElementAt(i + 2).Value
             'Screen Co ordinates
             Dim x11, y11, x12, y12, x13, y13 As Single
             Dim vt1 As New Vector3(v1.X, v1.Y, v1.Z)
@@ -377,7 +377,7 @@ Namespace DX
                 'From right
                 If container.Contains(CInt(x11), CInt(y11)) = True Then Return True
                 If container.Contains(CInt(x12), CInt(y12)) = True Then Return True
-                If container.Contains(CInt(x12), CInt(y12)) = True Then Return True
+                If container.Contains(CInt(x13), CInt(y13)) = True Then Return True
 
                 Dim triRect As Rectangle
                 ' Each edge's bounding rectangle is tested against the box. The Single coordinates
@@ -399,7 +399,7 @@ Namespace DX
 
         Next
 
-        Return False
+        Return bFromLeft AndAlso Me.m_GraphicsPositionNormalColoredVertices.Vertices.Count > 0
 
     End Function
 

@@ -119,6 +119,7 @@ Namespace DX
             If UseTexture = False Or tex Is Nothing Then
                 ' One extra slot because data is written from slot 1. Lock(0, 0) maps the whole
                 ' buffer, and slot 0 is never written.
+                If Not m_vbTriangles Is Nothing Then m_vbTriangles.Dispose()
                 Me.m_vbTriangles = New VertexBuffer(GetType(CustomVertex.PositionNormalColored), m_PositionNormalColoredVertex.Count + 1, m_D3DDev, Usage.None, VertexFormats.Normal Or VertexFormats.PositionNormal Or VertexFormats.Diffuse, Pool.Managed)
                 Dim data As CustomVertex.PositionNormalColored() = vbTriangles.Lock(0, 0)
                 ' SortedDictionary yields values in ascending key order, so the buffer follows the
@@ -132,6 +133,7 @@ Namespace DX
                 ' Three vertices per selected triangle, plus the unused slot 0. TotalSelected must
                 ' be at least the number of True entries in SelectedList, or data1(k) runs past
                 ' the end.
+                If Not m_vbTrianglesForSelection Is Nothing Then m_vbTrianglesForSelection.Dispose()
                 Me.m_vbTrianglesForSelection = New VertexBuffer(GetType(CustomVertex.PositionNormalColored), (TotalSelected * 3) + 1, m_D3DDev, Usage.None, VertexFormats.Normal Or VertexFormats.PositionNormal Or VertexFormats.Diffuse, Pool.Managed)
                 Dim data1 As CustomVertex.PositionNormalColored() = vbTrianglesForSelection.Lock(0, 0)
                 ' Selected triangles are drawn in one opaque mid-grey, which replaces their own
@@ -163,48 +165,50 @@ Namespace DX
             Else
                 ' This branch leaves vbTrianglesForSelection as an earlier call built it, or
                 ' Nothing.
+                If Not m_vbTriangles Is Nothing Then m_vbTriangles.Dispose()
                 Me.m_vbTriangles = New VertexBuffer(GetType(CustomVertex.PositionNormalTextured), m_PositionNormalColoredVertex.Count + 1, m_D3DDev, Usage.None, VertexFormats.Texture1 Or VertexFormats.PositionNormal, Pool.Managed)
                 Dim data As CustomVertex.PositionNormalTextured() = m_vbTriangles.Lock(0, 0)
                 Dim dx As Double
                 Dim dy As Double
                 Dim dz As Double
+                Dim orderedbyindex = m_PositionNormalColoredVertex.Values.ToArray
 
-                ' Item(i) looks vertices up by key, so keys 0 to Count - 1 must all be present,
-                ' meaning no vertex was removed. Otherwise KeyNotFoundException is thrown. Each
-                ' step covers six vertices, two triangles. i moves forward by 3 and back inside
-                ' the body, so Step 6 still lands on the next pair. The guards check only the
-                ' first vertex of each triangle, so the count must be a multiple of three.
+                ' orderedbyindex(i) is the vertex at position i in key order, so gaps left in the
+                ' keys by removals do not matter. Each step covers six vertices, two triangles.
+                ' i moves forward by 3 and back inside the body, so Step 6 still lands on the
+                ' next pair. The guards check only the first vertex of each triangle, so the
+                ' count must be a multiple of three.
                 For i = 0 To m_PositionNormalColoredVertex.Count - 1 Step 6
                     If i <= m_PositionNormalColoredVertex.Count - 1 Then
                         ' Edge lengths become texture coordinates by dividing by 10 and then by
                         ' LengthFactor, so the texture repeats once per 10 * LengthFactor units.
                         ' Example: an edge 50 long with LengthFactor 1 gives 5, five repeats. A
                         ' LengthFactor of 0 gives Infinity or NaN, not an exception.
-                        dx = Math.Sqrt((m_PositionNormalColoredVertex.Item(i).X - m_PositionNormalColoredVertex.Item(i + 1).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i).Y - m_PositionNormalColoredVertex.Item(i + 1).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i).Z - m_PositionNormalColoredVertex.Item(i + 1).Z) ^ 2) / 10
-                        dy = Math.Sqrt((m_PositionNormalColoredVertex.Item(i + 2).X - m_PositionNormalColoredVertex.Item(i + 1).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Y - m_PositionNormalColoredVertex.Item(i + 1).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Z - m_PositionNormalColoredVertex.Item(i + 1).Z) ^ 2) / 10
-                        dz = Math.Sqrt((m_PositionNormalColoredVertex.Item(i + 2).X - m_PositionNormalColoredVertex.Item(i).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Y - m_PositionNormalColoredVertex.Item(i).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Z - m_PositionNormalColoredVertex.Item(i).Z) ^ 2) / 10
+                        dx = Math.Sqrt((orderedbyindex(i).X - orderedbyindex(i + 1).X) ^ 2 + (orderedbyindex(i).Y - orderedbyindex(i + 1).Y) ^ 2 + (orderedbyindex(i).Z - orderedbyindex(i + 1).Z) ^ 2) / 10
+                        dy = Math.Sqrt((orderedbyindex(i + 2).X - orderedbyindex(i + 1).X) ^ 2 + (orderedbyindex(i + 2).Y - orderedbyindex(i + 1).Y) ^ 2 + (orderedbyindex(i + 2).Z - orderedbyindex(i + 1).Z) ^ 2) / 10
+                        dz = Math.Sqrt((orderedbyindex(i + 2).X - orderedbyindex(i).X) ^ 2 + (orderedbyindex(i + 2).Y - orderedbyindex(i).Y) ^ 2 + (orderedbyindex(i + 2).Z - orderedbyindex(i).Z) ^ 2) / 10
                         dx /= LengthFactor
                         dy /= LengthFactor
                         dz /= LengthFactor
                         ' The first triangle gets (0,0), (dz,0) and (0,dy). dz is the edge from
                         ' its first vertex to its third, dy from its second to its third.
-                        data(i + 1) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i).X, m_PositionNormalColoredVertex.Item(i).Y, m_PositionNormalColoredVertex.Item(i).Z, m_PositionNormalColoredVertex.Item(i).Nx, m_PositionNormalColoredVertex.Item(i).Ny, m_PositionNormalColoredVertex.Item(i).Nz, 0, 0)
-                        data(i + 2) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i + 1).X, m_PositionNormalColoredVertex.Item(i + 1).Y, m_PositionNormalColoredVertex.Item(i + 1).Z, m_PositionNormalColoredVertex.Item(i + 1).Nx, m_PositionNormalColoredVertex.Item(i + 1).Ny, m_PositionNormalColoredVertex.Item(i + 1).Nz, dz, 0)
-                        data(i + 3) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i + 2).X, m_PositionNormalColoredVertex.Item(i + 2).Y, m_PositionNormalColoredVertex.Item(i + 2).Z, m_PositionNormalColoredVertex.Item(i + 2).Nx, m_PositionNormalColoredVertex.Item(i + 2).Ny, m_PositionNormalColoredVertex.Item(i + 2).Nz, 0, dy)
+                        data(i + 1) = New CustomVertex.PositionNormalTextured(orderedbyindex(i).X, orderedbyindex(i).Y, orderedbyindex(i).Z, orderedbyindex(i).Nx, orderedbyindex(i).Ny, orderedbyindex(i).Nz, 0, 0)
+                        data(i + 2) = New CustomVertex.PositionNormalTextured(orderedbyindex(i + 1).X, orderedbyindex(i + 1).Y, orderedbyindex(i + 1).Z, orderedbyindex(i + 1).Nx, orderedbyindex(i + 1).Ny, orderedbyindex(i + 1).Nz, dz, 0)
+                        data(i + 3) = New CustomVertex.PositionNormalTextured(orderedbyindex(i + 2).X, orderedbyindex(i + 2).Y, orderedbyindex(i + 2).Z, orderedbyindex(i + 2).Nx, orderedbyindex(i + 2).Ny, orderedbyindex(i + 2).Nz, 0, dy)
                     End If
                     i = i + 3
                     If i <= m_PositionNormalColoredVertex.Count - 1 Then
-                        dx = Math.Sqrt((m_PositionNormalColoredVertex.Item(i).X - m_PositionNormalColoredVertex.Item(i + 1).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i).Y - m_PositionNormalColoredVertex.Item(i + 1).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i).Z - m_PositionNormalColoredVertex.Item(i + 1).Z) ^ 2) / 10
-                        dy = Math.Sqrt((m_PositionNormalColoredVertex.Item(i + 2).X - m_PositionNormalColoredVertex.Item(i + 1).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Y - m_PositionNormalColoredVertex.Item(i + 1).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Z - m_PositionNormalColoredVertex.Item(i + 1).Z) ^ 2) / 10
-                        dz = Math.Sqrt((m_PositionNormalColoredVertex.Item(i + 2).X - m_PositionNormalColoredVertex.Item(i).X) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Y - m_PositionNormalColoredVertex.Item(i).Y) ^ 2 + (m_PositionNormalColoredVertex.Item(i + 2).Z - m_PositionNormalColoredVertex.Item(i).Z) ^ 2) / 10
+                        dx = Math.Sqrt((orderedbyindex(i).X - orderedbyindex(i + 1).X) ^ 2 + (orderedbyindex(i).Y - orderedbyindex(i + 1).Y) ^ 2 + (orderedbyindex(i).Z - orderedbyindex(i + 1).Z) ^ 2) / 10
+                        dy = Math.Sqrt((orderedbyindex(i + 2).X - orderedbyindex(i + 1).X) ^ 2 + (orderedbyindex(i + 2).Y - orderedbyindex(i + 1).Y) ^ 2 + (orderedbyindex(i + 2).Z - orderedbyindex(i + 1).Z) ^ 2) / 10
+                        dz = Math.Sqrt((orderedbyindex(i + 2).X - orderedbyindex(i).X) ^ 2 + (orderedbyindex(i + 2).Y - orderedbyindex(i).Y) ^ 2 + (orderedbyindex(i + 2).Z - orderedbyindex(i).Z) ^ 2) / 10
                         dx /= LengthFactor
                         dy /= LengthFactor
                         dz /= LengthFactor
                         ' The second triangle gets (0,dz), (dx,0) and (0,0), with lengths measured
                         ' on its own three vertices.
-                        data(i + 1) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i).X, m_PositionNormalColoredVertex.Item(i).Y, m_PositionNormalColoredVertex.Item(i).Z, m_PositionNormalColoredVertex.Item(i).Nx, m_PositionNormalColoredVertex.Item(i).Ny, m_PositionNormalColoredVertex.Item(i).Nz, 0, dz)
-                        data(i + 2) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i + 1).X, m_PositionNormalColoredVertex.Item(i + 1).Y, m_PositionNormalColoredVertex.Item(i + 1).Z, m_PositionNormalColoredVertex.Item(i + 1).Nx, m_PositionNormalColoredVertex.Item(i + 1).Ny, m_PositionNormalColoredVertex.Item(i + 1).Nz, dx, 0)
-                        data(i + 3) = New CustomVertex.PositionNormalTextured(m_PositionNormalColoredVertex.Item(i + 2).X, m_PositionNormalColoredVertex.Item(i + 2).Y, m_PositionNormalColoredVertex.Item(i + 2).Z, m_PositionNormalColoredVertex.Item(i + 2).Nx, m_PositionNormalColoredVertex.Item(i + 2).Ny, m_PositionNormalColoredVertex.Item(i + 2).Nz, 0, 0)
+                        data(i + 1) = New CustomVertex.PositionNormalTextured(orderedbyindex(i).X, orderedbyindex(i).Y, orderedbyindex(i).Z, orderedbyindex(i).Nx, orderedbyindex(i).Ny, orderedbyindex(i).Nz, 0, dz)
+                        data(i + 2) = New CustomVertex.PositionNormalTextured(orderedbyindex(i + 1).X, orderedbyindex(i + 1).Y, orderedbyindex(i + 1).Z, orderedbyindex(i + 1).Nx, orderedbyindex(i + 1).Ny, orderedbyindex(i + 1).Nz, dx, 0)
+                        data(i + 3) = New CustomVertex.PositionNormalTextured(orderedbyindex(i + 2).X, orderedbyindex(i + 2).Y, orderedbyindex(i + 2).Z, orderedbyindex(i + 2).Nx, orderedbyindex(i + 2).Ny, orderedbyindex(i + 2).Nz, 0, 0)
                     End If
                     i = i - 3
                 Next

@@ -67,13 +67,13 @@ Namespace DX
         End Function
 
         ''' <summary>
-        ''' The drag rectangle always starts at (x1,y1) and extends right and down by the absolute
-        ''' differences. Only the symbol's top-left corner is tested. minDistance is the distance
-        ''' from the symbol centre to the nearer drag corner.
+        ''' The drag rectangle spans (x1,y1) and (x2,y2) whichever way it was dragged. Only the
+        ''' symbol's top-left corner is tested. minDistance is the distance from the symbol centre
+        ''' to the nearer drag corner.
         ''' </summary>
         Public Function PerformHitTest(ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer, ByRef minDistance As Double) As Boolean
             If Me.check Then
-                Dim rect = New Rectangle(x1, y1, Math.Abs(x2 - x1), Math.Abs(y2 - y1))
+                Dim rect = New Rectangle(Math.Min(x1, x2), Math.Min(y1, y2), Math.Abs(x2 - x1), Math.Abs(y2 - y1))
                 If rect.Contains(Me.rect.Location.X, Me.rect.Location.Y) Then
                     Dim minDistance1 As Double = Math.Sqrt((Me.rect.X + Me.rect.Width / 2 - x1) ^ 2 + (Me.rect.Y + Me.rect.Height / 2 - y1) ^ 2)
                     Dim minDistance2 As Double = Math.Sqrt((Me.rect.X + Me.rect.Width / 2 - x2) ^ 2 + (Me.rect.Y + Me.rect.Height / 2 - y2) ^ 2)

@@ -85,7 +85,7 @@ Public Class cGraphicsModelCollection
     ''' On return ModelList holds the 1-based positions of the hit models in slots 1..n, nearest
     ''' first; slot 0 is not used.
     ''' </summary>
-    Public Function PerformHitTest(ByVal x As Integer, ByVal y As Integer, ByRef ModelList() As Integer, ByVal Distance() As Double) As Boolean
+    Public Function PerformHitTest(ByVal x As Integer, ByVal y As Integer, ByRef ModelList() As Integer, ByRef Distance() As Double) As Boolean
         ReDim ModelList(m_Models.Count), Distance(m_Models.Count)
         Dim iIndex As Integer
         iIndex = 0
@@ -261,7 +261,7 @@ Public Class cGraphicsPositionColoredLineCollection
         Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex)             'remove the first point
         Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex + 1)         'remove the second point
         Call m_StartingPointIndex.Remove(Index)
-        Call m_Selected.RemoveAt(Index)
+        Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index).Count())
         RemoveLine = True
     End Function
     Public Function RemoveLines(ByVal TotalLines As Integer, ByVal Index() As Integer) As Boolean
@@ -271,7 +271,7 @@ Public Class cGraphicsPositionColoredLineCollection
             Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex)             'remove the first point
             Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex + 1)         'remove the second point
             Call m_StartingPointIndex.Remove(Index(iIndex))
-            Call m_Selected.RemoveAt(Index(iIndex))
+            Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index(iIndex)).Count())
         Next
         RemoveLines = True
     End Function
@@ -295,11 +295,11 @@ Public Class cGraphicsPositionColoredLineCollection
     Public Function PerformHitTest(ByVal x As Integer, ByVal y As Integer, ByRef minDistance As Double) As Boolean
         Dim isHit As Boolean
         isHit = False
-        ' Vertex keys i and i+1 are treated as the two ends of one line, matching the order in
-        ' which the AddLines methods add them.
+        ' The vertices at positions i and i+1 in key order are treated as the two ends of one line,
+        ' matching the order in which the AddLines methods add them.
         For i = 0 To m_GraphicsPositionColoredVertices.Vertices.Count - 1 Step 2
-            Dim fromVertex = m_GraphicsPositionColoredVertices.Vertices.Item(i)
-            Dim toVertex = m_GraphicsPositionColoredVertices.Vertices.Item(i + 1)
+            Dim fromVertex = m_GraphicsPositionColoredVertices.Vertices.ElementAt(i).Value
+            Dim toVertex = m_GraphicsPositionColoredVertices.Vertices.ElementAt(i + 1).Value
             Dim projVector1 As New Microsoft.DirectX.Vector3(fromVertex.X, fromVertex.Y, fromVertex.Z)
             projVector1.Project(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World)
             Dim xi1 As Single, yi1 As Single, Zi1 As Single
@@ -349,8 +349,8 @@ Public Class cGraphicsPositionColoredLineCollection
         isHit = False
 
         For i = 0 To m_GraphicsPositionColoredVertices.Vertices.Count - 1 Step 2
-            Dim fromVertex = m_GraphicsPositionColoredVertices.Vertices(i)
-            Dim toVertex = m_GraphicsPositionColoredVertices.Vertices(i + 1)
+            Dim fromVertex = m_GraphicsPositionColoredVertices.Vertices.ElementAt(i).Value
+            Dim toVertex = m_GraphicsPositionColoredVertices.Vertices.ElementAt(i + 1).Value
             Dim projVector1 As New Microsoft.DirectX.Vector3(fromVertex.X, fromVertex.Y, fromVertex.Z)
             projVector1.Project(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World)
             Dim xi1 As Single, yi1 As Single
@@ -364,6 +364,7 @@ Public Class cGraphicsPositionColoredLineCollection
             If boxInside Then
                 If Not (hRect.Contains(xi1, yi1)) Then Return False
                 If Not (hRect.Contains(xj1, yj1)) Then Return False
+                isHit = True
             Else
                 If (hRect.Contains(xi1, yi1)) Then Return True
                 If (hRect.Contains(xj1, yj1)) Then Return True
@@ -507,6 +508,7 @@ Public Class cGraphicsPositionColoredVertexCollection
         Dim i As Integer
         ' A new buffer is built on each call with one slot more than the vertex count; slot 0 is
         ' not written and vertices go to slots 1..Count, so drawing must start at vertex 1.
+        If Not m_vbLines Is Nothing Then m_vbLines.Dispose()
         m_vbLines = New Microsoft.DirectX.Direct3D.VertexBuffer(GetType( _
                 Microsoft.DirectX.Direct3D.CustomVertex.PositionColored), _
                 m_PositionColoredVertex.Count + 1, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.None, _
