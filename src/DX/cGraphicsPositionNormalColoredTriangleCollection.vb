@@ -219,8 +219,8 @@ Namespace DX
         m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex)
         m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 1)
         m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 2)
+        m_Selected.RemoveAt(m_StartingPointIndex.Keys.ToList.IndexOf(Index))
         m_StartingPointIndex.Remove(Index)
-        m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index).Count())
         Return True
     End Function
 
@@ -232,8 +232,8 @@ Namespace DX
             m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex)
             m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 1)
             m_GraphicsPositionNormalColoredVertices.RemoveVertex(StartPointIndex + 2)
+            m_Selected.RemoveAt(m_StartingPointIndex.Keys.ToList.IndexOf(Index(i)))
             m_StartingPointIndex.Remove(Index(i))
-            m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index(i)).Count())
         Next i
 
 

@@ -260,8 +260,8 @@ Public Class cGraphicsPositionColoredLineCollection
         ' Both ends are removed by key: the start and start + 1.
         Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex)             'remove the first point
         Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex + 1)         'remove the second point
+        Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.ToList.IndexOf(Index))
         Call m_StartingPointIndex.Remove(Index)
-        Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index).Count())
         RemoveLine = True
     End Function
     Public Function RemoveLines(ByVal TotalLines As Integer, ByVal Index() As Integer) As Boolean
@@ -270,8 +270,8 @@ Public Class cGraphicsPositionColoredLineCollection
             actualStartIndex = m_StartingPointIndex.Item(Index(iIndex))
             Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex)             'remove the first point
             Call m_GraphicsPositionColoredVertices.RemoveVertex(actualStartIndex + 1)         'remove the second point
+            Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.ToList.IndexOf(Index(iIndex)))
             Call m_StartingPointIndex.Remove(Index(iIndex))
-            Call m_Selected.RemoveAt(m_StartingPointIndex.Keys.Where(Function(k) k < Index(iIndex)).Count())
         Next
         RemoveLines = True
     End Function
