@@ -115,7 +115,7 @@ Namespace DX
 
 
             ' Set the vertex format to something we can use.
-            m_D3DDev.VertexFormat = MeshVertex.Format
+            m_D3DDev.VertexFormat = ShadowVertex.Format
 
             ' Set the stream (containing the vertex information).
             m_D3DDev.SetStreamSource(0, squareVertexBuffer, 0)

@@ -598,7 +598,7 @@ Namespace DX
 
                 Dim light4 As New cDXLight()
                 light4.Enabled = True
-                light4.LightType = LightType.Directional
+                light4.LightType = LightType.Point
                 light4.Diffuse = Color.FromArgb(255, 255, 255, 255)
                 light4.Specular = Color.FromArgb(255, 255, 255, 255)
                 light4.Ambient = Color.FromArgb(255, 255, 255, 255)

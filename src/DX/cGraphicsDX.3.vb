@@ -175,9 +175,10 @@ Partial Public Class cGraphicsDX
         lookdir = New Microsoft.DirectX.Vector3(m_Focus.X - m_Eye.X, m_Focus.Y - m_Eye.Y, m_Focus.Z - m_Eye.Z)
         VVV = New Microsoft.DirectX.Vector3(0, 0, 1)
         ' The right vector is perpendicular to the view direction and the Z axis. When the view
-        ' direction is parallel to Z, the cross product is zero and there is no defined right
-        ' vector.
+        ' direction is parallel to Z, that cross product is zero, so the Y axis is used instead,
+        ' as GetCameraVector does for the views that look down Z.
         Right2 = Microsoft.DirectX.Vector3.Cross(lookdir, VVV)
+        If Right2.Length = 0 Then Right2 = Microsoft.DirectX.Vector3.Cross(lookdir, New Microsoft.DirectX.Vector3(0, 1, 0))
         'calculate the unit Right vector
         Right2.Normalize()
 
@@ -199,7 +200,7 @@ Partial Public Class cGraphicsDX
             bottom = -wd2 + m_DY
             viewMatrix = LookAt(m_Eye.X + Right2.X, m_Eye.Y + Right2.Y, m_Eye.Z + Right2.Z, m_Focus.X + Right2.X, m_Focus.Y + Right2.Y, m_Focus.Z + Right2.Z)
         ElseIf (LeftOrRight = "LEFT") Then    'left
-            m_D3DDev.RenderState.BlendFactor = Color.FromArgb(255, 128, 128, 0)
+            m_D3DDev.RenderState.BlendFactor = Color.FromArgb(255, 128, 0, 0)
             left = -ratio * wd2 + 0.5 * eyesep * ndfl - m_DX
             right = ratio * wd2 + 0.5 * eyesep * ndfl - m_DX
             topp = wd2 + m_DY

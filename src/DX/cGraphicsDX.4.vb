@@ -52,7 +52,7 @@ Namespace DX
             Dim ncount As Integer = 0
             ' num is the line count passed to DrawPrimitives. The buffer gets num * 2 + 1 vertices
             ' because index 0 is left unused and drawing starts at vertex 1.
-            Dim num As Integer = 30
+            Dim num As Integer = 15
             vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (num * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
             ' Offsets 0, 0 lock the whole buffer. Slots are filled from index 1 upward.
             Dim verts() As CustomVertex.TransformedColored = vbAxesLines.Lock(0, 0)
@@ -367,7 +367,7 @@ Namespace DX
                     m_D3DDev.RenderState.AlphaBlendEnable = True
                     m_D3DDev.RenderState.AntiAliasedLineEnable = True
                     m_D3DDev.RenderState.SourceBlend = Blend.SourceAlpha
-                    m_D3DDev.RenderState.DestinationBlend = Blend.BothInvSourceAlpha
+                    m_D3DDev.RenderState.DestinationBlend = Blend.InvSourceAlpha
 
                     ' Precedence is Effect1, then Shader2, then Shader1, then a plain draw. While
                     ' Effect1 is active, a mesh is drawn only during its pass; outside the pass

@@ -338,6 +338,7 @@ Namespace DX
             m_D3DDev.SetStreamSource(0, vbCubeG, 0)
             m_D3DDev.VertexFormat = Direct3D.CustomVertex.TransformedColored.Format
             m_D3DDev.SetTexture(0, Nothing)
+            m_D3DDev.RenderState.AlphaBlendEnable = True
             m_D3DDev.RenderState.SourceBlend = Direct3D.Blend.SourceAlpha
             m_D3DDev.RenderState.AntiAliasedLineEnable = False
             m_D3DDev.DrawPrimitives(Direct3D.PrimitiveType.LineList, 1, n)
@@ -657,7 +658,7 @@ Namespace DX
             Dim clr As Integer
             Dim index As Integer = 0
             ' Lines are partly transparent: an alpha of 200 out of 255 is about 78% opaque.
-            Dim alpha As Integer = m_FPSProfileSpeed
+            Dim alpha As Integer = 200
             Dim x As Double, y As Double, z As Double
             Dim X1 As Double, Y1 As Double, Z1 As Double
             For n = 1 To DXNumberTempLines

@@ -93,8 +93,8 @@ Partial Public Class cGraphicsDX
 
         Dim l As Int32 = 0
 
-        ' Lights 0-3 are first disabled and reloaded from MainLights. The blocks below then
-        ' re-enable only the ones the current view needs.
+        ' Lights 0-3 are first disabled and reloaded from MainLights, and light 4 is disabled.
+        ' The blocks below then re-enable only the ones the current view needs.
         l = 0
         m_D3DDev.Lights(l).Enabled = False
         m_D3DDev.Lights(l).Type = MainLights(l).LightType
@@ -137,6 +137,8 @@ Partial Public Class cGraphicsDX
         m_D3DDev.Lights(l).Falloff = MainLights(l).Falloff
         m_D3DDev.Lights(l).Attenuation0 = MainLights(l).Attenuation0
 
+        l = 4
+        m_D3DDev.Lights(l).Enabled = False
 
         l = 1
         m_D3DDev.Lights(l).Enabled = True

@@ -407,12 +407,13 @@ Partial Public Class cGraphicsDX
             ' initialization runs further down.
             Dim MultiSample As Boolean = TryMultiSampling(Target, win)
             caps = Direct3D.Manager.GetDeviceCaps(0, Microsoft.DirectX.Direct3D.DeviceType.Hardware)
-            ' When hardware transform and lighting is supported but a pure device is not, neither
-            ' branch assigns createFlags, so it reaches CreateDeviceWithConditions as zero, with
-            ' no flags.
+            ' When hardware transform and lighting is supported but a pure device is not, the
+            ' device gets hardware vertex processing without the pure flag.
             If caps.DeviceCaps.SupportsHardwareTransformAndLight Then
                 If caps.DeviceCaps.SupportsPureDevice Then
                     createFlags = Direct3D.CreateFlags.PureDevice Or Direct3D.CreateFlags.HardwareVertexProcessing Or Direct3D.CreateFlags.MultiThreaded Or Direct3D.CreateFlags.FpuPreserve
+                Else
+                    createFlags = Direct3D.CreateFlags.HardwareVertexProcessing Or Direct3D.CreateFlags.MultiThreaded Or Direct3D.CreateFlags.FpuPreserve
                 End If
             Else
                 createFlags = Direct3D.CreateFlags.SoftwareVertexProcessing Or Direct3D.CreateFlags.MultiThreaded Or Direct3D.CreateFlags.FpuPreserve
