@@ -296,6 +296,7 @@ Partial Public Class cGraphicsDX
 
 
         ' Two vertices per dash, plus the unused slot 0.
+        If vbCubeSelection IsNot Nothing Then vbCubeSelection.Dispose()
         vbCubeSelection = New VertexBuffer(GetType(CustomVertex.TransformedColored), iLenPoints * 2 + 1, m_D3DDev, 0, VertexFormats.Transformed Or VertexFormats.Diffuse, Pool.Managed)
 
         'lock the vertex buffer to start writing to it
@@ -411,6 +412,7 @@ Partial Public Class cGraphicsDX
         Dim i As Integer
 
 
+        If vbCubeG IsNot Nothing Then vbCubeG.Dispose()
         vbCubeG = New VertexBuffer(GetType(CustomVertex.TransformedColored), n + 1, m_D3DDev, 0, VertexFormats.Transformed Or VertexFormats.Diffuse, Pool.Managed)
 
         'lock the vertex buffer to start writing to it

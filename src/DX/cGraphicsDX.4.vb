@@ -53,6 +53,7 @@ Namespace DX
             ' num is the line count passed to DrawPrimitives. The buffer gets num * 2 + 1 vertices
             ' because index 0 is left unused and drawing starts at vertex 1.
             Dim num As Integer = 15
+            If vbAxesLines IsNot Nothing Then vbAxesLines.Dispose()
             vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (num * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
             ' Offsets 0, 0 lock the whole buffer. Slots are filled from index 1 upward.
             Dim verts() As CustomVertex.TransformedColored = vbAxesLines.Lock(0, 0)

@@ -314,6 +314,7 @@ Namespace DX
 
             ' Slot 0 is never filled. Vertices go into slots 1 to 2n and drawing starts at vertex
             ' 1, so the buffer holds 2n+1 entries. A new buffer replaces the field on every call.
+            If vbCubeG IsNot Nothing Then vbCubeG.Dispose()
             vbCubeG = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.TransformedColored), n * 2 + 1, m_D3DDev,
                                                 Direct3D.Usage.None,
                                                 Direct3D.CustomVertex.TransformedColored.Format, Direct3D.Pool.Managed)
@@ -435,6 +436,7 @@ Namespace DX
             If n1 = 0 Then Return False
 
             'USE VERTEX BUFFER FOR DRAWING
+            If vbTempLines IsNot Nothing Then vbTempLines.Dispose()
             vbTempLines = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.PositionColored), n1 * 2 + 1,
                                                     m_D3DDev, Direct3D.Usage.None,
                                                     Direct3D.CustomVertex.PositionColored.Format, Direct3D.Pool.Managed)
@@ -648,6 +650,7 @@ Namespace DX
             Dim Coord() As Direct3D.CustomVertex.TransformedColored
 
             'USE VERTEX BUFFER FOR DRAWING
+            If vbTempLines IsNot Nothing Then vbTempLines.Dispose()
             vbTempLines = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.TransformedColored), n1 * 2 + 1,
                                                     m_D3DDev, Direct3D.Usage.None,
                                                     Direct3D.CustomVertex.TransformedColored.Format, Direct3D.Pool.Managed)
