@@ -314,6 +314,7 @@ Namespace DX
 
             ' Slot 0 is never filled. Vertices go into slots 1 to 2n and drawing starts at vertex
             ' 1, so the buffer holds 2n+1 entries. A new buffer replaces the field on every call.
+            If vbCubeG IsNot Nothing Then vbCubeG.Dispose()
             vbCubeG = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.TransformedColored), n * 2 + 1, m_D3DDev,
                                                 Direct3D.Usage.None,
                                                 Direct3D.CustomVertex.TransformedColored.Format, Direct3D.Pool.Managed)
@@ -338,6 +339,7 @@ Namespace DX
             m_D3DDev.SetStreamSource(0, vbCubeG, 0)
             m_D3DDev.VertexFormat = Direct3D.CustomVertex.TransformedColored.Format
             m_D3DDev.SetTexture(0, Nothing)
+            m_D3DDev.RenderState.AlphaBlendEnable = True
             m_D3DDev.RenderState.SourceBlend = Direct3D.Blend.SourceAlpha
             m_D3DDev.RenderState.AntiAliasedLineEnable = False
             m_D3DDev.DrawPrimitives(Direct3D.PrimitiveType.LineList, 1, n)
@@ -434,6 +436,7 @@ Namespace DX
             If n1 = 0 Then Return False
 
             'USE VERTEX BUFFER FOR DRAWING
+            If vbTempLines IsNot Nothing Then vbTempLines.Dispose()
             vbTempLines = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.PositionColored), n1 * 2 + 1,
                                                     m_D3DDev, Direct3D.Usage.None,
                                                     Direct3D.CustomVertex.PositionColored.Format, Direct3D.Pool.Managed)
@@ -647,6 +650,7 @@ Namespace DX
             Dim Coord() As Direct3D.CustomVertex.TransformedColored
 
             'USE VERTEX BUFFER FOR DRAWING
+            If vbTempLines IsNot Nothing Then vbTempLines.Dispose()
             vbTempLines = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.TransformedColored), n1 * 2 + 1,
                                                     m_D3DDev, Direct3D.Usage.None,
                                                     Direct3D.CustomVertex.TransformedColored.Format, Direct3D.Pool.Managed)
@@ -657,7 +661,7 @@ Namespace DX
             Dim clr As Integer
             Dim index As Integer = 0
             ' Lines are partly transparent: an alpha of 200 out of 255 is about 78% opaque.
-            Dim alpha As Integer = m_FPSProfileSpeed
+            Dim alpha As Integer = 200
             Dim x As Double, y As Double, z As Double
             Dim X1 As Double, Y1 As Double, Z1 As Double
             For n = 1 To DXNumberTempLines
