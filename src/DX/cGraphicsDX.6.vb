@@ -36,6 +36,7 @@ Partial Public Class cGraphicsDX
                 ' because dataIndex is raised before each write, and DrawPrimitives starts at
                 ' vertex 1. With 3 lines the buffer holds 7 vertices and vertices 1 to 6 are
                 ' drawn.
+                If vbCubeSnap IsNot Nothing Then vbCubeSnap.Dispose()
                 vbCubeSnap = New VertexBuffer(GetType(CustomVertex.TransformedColored), 1 + TotalNumberLines, m_D3DDev, 0, CustomVertex.TransformedColored.Format, Microsoft.DirectX.Direct3D.Pool.Managed)
                 Dim vbData() As CustomVertex.TransformedColored
                 vbData = CType(vbCubeSnap.Lock(0, Nothing), CustomVertex.TransformedColored())
@@ -102,6 +103,7 @@ Partial Public Class cGraphicsDX
                 Dim TotalNumberLines As Integer
                 NumberLines = SnapModel.SnapStyle(m_SnapStyleIndex).NumberLines
                 TotalNumberLines = 2 * NumberLines
+                If vbCubeSnap IsNot Nothing Then vbCubeSnap.Dispose()
                 vbCubeSnap = New VertexBuffer(GetType(CustomVertex.TransformedColored), 1 + TotalNumberLines, m_D3DDev, 0, CustomVertex.TransformedColored.Format, Microsoft.DirectX.Direct3D.Pool.Managed)
                 Dim vbData() As CustomVertex.TransformedColored
                 vbData = CType(vbCubeSnap.Lock(0, Nothing), CustomVertex.TransformedColored())
@@ -439,6 +441,8 @@ Partial Public Class cGraphicsDX
         Dim CurrentEyeHeight As Double
         Dim DxFact As Single
         Dim DyFact As Single
+        DxFact = DXProjection
+        DyFact = DyProjection
         ' Grows the shorter side of the rectangle around its centre until it matches the picture's
         ' aspect ratio, so the zoom never stretches the view. On an 800x600 picture a 200x100
         ' window becomes 200x150, with its top moved up 25 pixels.
@@ -460,7 +464,7 @@ Partial Public Class cGraphicsDX
         DXPreviousCurrentDY = DyFact
         ''=========================
         ''======= Check if Ortho View
-        If m_OrthoView = 3 Or m_OrthoView = 4 Then
+        If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
             PerformZoomWindowOrtho(picDx, Sx1, Sy1, Sx2, Sy2, w, h)
             Return True
         Else
@@ -499,6 +503,8 @@ Partial Public Class cGraphicsDX
         Dim CurrentEyeHeight As Double
         Dim DxFact As Single
         Dim DyFact As Single
+        DxFact = DXProjection
+        DyFact = DyProjection
         If picDx.Height / picDx.Width * w > h Then
             h = picDx.Height / picDx.Width * w
             Sy1 = CInt((Sy1 + Sy2) / 2 - (h / 2))

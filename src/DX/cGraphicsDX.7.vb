@@ -503,6 +503,8 @@ Partial Public Class cGraphicsDX
         Dim w1u As Double
         Dim w1v As Double
         antangle = sweepAngle / 12
+        ' A zero sweep has no chords, and a zero Step would never end the loop below.
+        If antangle = 0 Then Return rst
         Dim i As Double
         ' Each chord spans sweepAngle/12, so every arc has 12 segments whatever the radius. For
         ' example, start 0 and sweep 90 give chords starting at 0, 7.5, up to 82.5.
@@ -667,7 +669,7 @@ Partial Public Class cGraphicsDX
         m_SnapEdgeIndex = 0
         m_SnapRelativeDistance = 0
 
-        m_ShowSnap = True
+        m_ShowSnap = False
         Return False
     End Function
     Public Shared Function isDisplayModeOkay(ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal iDepth As Integer) As Boolean
