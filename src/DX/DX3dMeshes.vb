@@ -54,10 +54,10 @@ Public Class DX3dMeshes
 
 
         RotationMatrix = Microsoft.DirectX.Matrix.Identity
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
-        ReturnMatrix = Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
+        ReturnMatrix = RotationMatrix * Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
 
         Return ReturnMatrix
 
@@ -102,7 +102,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -126,7 +126,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -151,7 +151,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -176,7 +176,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
