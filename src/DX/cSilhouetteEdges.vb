@@ -5,13 +5,13 @@ Namespace DX
 <cClassID("6d7a732b-d9cf-4b54-9cb0-7753c5187a8d")>
 Public Class cSilhouetteEdges
     ''' <summary>
-    ''' The locked mesh buffer is split using this structure's layout, including the FVF field, so
-    ''' the mesh's vertex stride must match it.
+    ''' The locked mesh buffer is split using this structure's layout, position and normal (the
+    ''' shared FVF field takes no room), so the mesh's vertex stride must match it.
     ''' </summary>
     Private Structure MeshVertex
         Public position As Microsoft.DirectX.Vector3
         Public normal As Microsoft.DirectX.Vector3
-        Public FVF As Microsoft.DirectX.Direct3D.VertexFormats
+        Public Shared FVF As Microsoft.DirectX.Direct3D.VertexFormats
         Public Sub initialize()
             FVF = VertexFormats.Position Or VertexFormats.Normal
         End Sub
@@ -57,7 +57,7 @@ Public Class cSilhouetteEdges
 
         ' create vertexdeclaration
 
-        createVertexDeclaration()
+        If Not createVertexDeclaration() Then Throw New System.Exception("Could not create the silhouette edge vertex declaration")
 
     End Sub
     Public Sub render()
@@ -125,7 +125,7 @@ Public Class cSilhouetteEdges
     Private Sub genEdgeIndices(ByRef msh As Microsoft.DirectX.Direct3D.Mesh)
 
         Dim _numEdges As Integer
-        Dim _indices() As Short
+        Dim _indices() As Integer
         Dim i As Integer
 
         ' Edges are counted per face, so an edge shared by two faces appears twice.
@@ -135,15 +135,15 @@ Public Class cSilhouetteEdges
         ' every triangle has 3 vertices
         _numFaces = _numEdges * 2
 
-        _ib = New IndexBuffer(GetType(Short), (_numEdges * 6 * 2), _device, Usage.WriteOnly, Pool.Managed)
+        _ib = New IndexBuffer(GetType(Integer), (_numEdges * 6 * 2), _device, Usage.WriteOnly, Pool.Managed)
         _indices = _ib.Lock(0, 0)
 
         '  setup 2 triangles per edge
         For i = 0 To _numEdges - 1 Step 1
 
             ' Quad i uses vertices 4i..4i+3 as the triangles (0,1,2) and (1,3,2). For edge 2 the
-            ' indices are 8, 9, 10, 9, 11, 10. Values above 32767 do not fit in Short, which
-            ' limits the mesh to 2730 faces.
+            ' indices are 8, 9, 10, 9, 11, 10. The indices are 32-bit, because past 2730 faces
+            ' the values go above 32767 and would not fit in Short.
             _indices(i * 6) = i * 4
             _indices(i * 6 + 1) = i * 4 + 1
             _indices(i * 6 + 2) = i * 4 + 2
@@ -180,8 +180,8 @@ Public Class cSilhouetteEdges
         _mv = msh.LockVertexBuffer(GetType(MeshVertex), 0, numVerts)
         v = msh.LockIndexBuffer(GetType(Short), 0, numFaces * 3)
         ' Adjacency values are narrowed to Short here, so face indices must fit in 16 bits.
-        ReDim _adjIndices(UBound(adjBuffer) - 1)
-        For i As Integer = 0 To UBound(adjBuffer) - 1
+        ReDim _adjIndices(UBound(adjBuffer))
+        For i As Integer = 0 To UBound(adjBuffer)
             _adjIndices(i) = adjBuffer(i)
         Next
         ' get current facenormal
@@ -385,9 +385,10 @@ Public Class cSilhouetteEdges
             _q01.faceNormal1 = faceNormal
             _q01.faceNormal2 = adjFaceNormals(0)
 
-
+            _ev(i * 12) = _q00 : _ev(i * 12 + 2) = _q01
             _q00.normal = o0.normal
             _q01.normal = o1.normal
+            _ev(i * 12 + 1) = _q00 : _ev(i * 12 + 3) = _q01
 
             _q10.position = o1.position
             _q10.normal = New Microsoft.DirectX.Vector3(0.0F, 0.0F, 0.0F)
@@ -400,9 +401,10 @@ Public Class cSilhouetteEdges
             _q11.faceNormal1 = faceNormal
             _q11.faceNormal2 = adjFaceNormals(1)
 
-
+            _ev(i * 12 + 4) = _q10 : _ev(i * 12 + 6) = _q11
             _q10.normal = o1.normal
             _q11.normal = o2.normal
+            _ev(i * 12 + 5) = _q10 : _ev(i * 12 + 7) = _q11
 
             _q20.position = o0.position
             _q20.normal = New Microsoft.DirectX.Vector3(0.0F, 0.0F, 0.0F)
@@ -415,11 +417,12 @@ Public Class cSilhouetteEdges
             _q21.faceNormal1 = faceNormal
             _q21.faceNormal2 = adjFaceNormals(2)
 
-
+            _ev(i * 12 + 8) = _q20 : _ev(i * 12 + 10) = _q21
             _q20.normal = o0.normal
 
 
             _q21.normal = o2.normal
+            _ev(i * 12 + 9) = _q20 : _ev(i * 12 + 11) = _q21
 
         Next
 
@@ -436,14 +439,14 @@ Public Class cSilhouetteEdges
         ' Each Float3 is 12 bytes, giving a 48-byte stride that must stay in step with EdgeVertex.
         Dim _vde() As VertexElement = {New VertexElement(0, 0, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Position, 0), _
                                        New VertexElement(0, 12, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, 0), _
-                                       New VertexElement(0, 24, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, 0), _
-                                       New VertexElement(0, 36, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, 0), _
+                                       New VertexElement(0, 24, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, 1), _
+                                       New VertexElement(0, 36, DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, 2), _
                                        VertexElement.VertexDeclarationEnd}
         Try
             _decl = New VertexDeclaration(_device, _vde)
 
         Catch
-            ' On failure _decl stays Nothing and render sets a Nothing declaration.
+            ' On failure _decl stays Nothing and the constructor throws.
             Return False
 
         End Try
