@@ -116,7 +116,7 @@ Namespace DX
     Public Sub BeginPass(ByVal SelectedPass As Integer)
       ' Begin must come before BeginPass. EndPass and End undo them in reverse order.
       eff1.Begin(0)
-      eff1.BeginPass(0)
+      eff1.BeginPass(SelectedPass)
     End Sub
 
     Public Sub DrawMesh(ByRef dev As Device, ByVal msh As Mesh)

@@ -61,7 +61,7 @@ Public Class cShadowVolume
         ' Note: It's ok if we allocate more than necessary because we'll only
         ' render the valid ones using the actual size.
         '
-        ReDim vertices((numVert * 6)) ' Two tris per edge, three verts per tri.
+        ReDim vertices((numFaces * 3 * 6)) ' Two tris per edge, three verts per tri.
         ReDim vEdgeIndices((numFaces * 6)) ' 2 verts per side, three sides per face.
 
         vMeshVertices = mesh.LockVertexBuffer(GetType(MeshVertex), 0, numVert)

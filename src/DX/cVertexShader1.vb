@@ -29,6 +29,7 @@ Public Class cVertexShader1
 
         h_lightDirection = vertexTable.GetConstant(Nothing, "lightDirection")
         h_World = vertexTable.GetConstant(Nothing, "world")
+        code.Dispose()
 
         code = ShaderLoader.CompileShaderFromFile("pixelShader.txt", "PSMain", Nothing, Nothing, "ps_1_1", ShaderFlags.None, errMsg, pixelTable)
         pShader = New PixelShader(dev, code)

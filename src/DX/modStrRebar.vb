@@ -301,15 +301,15 @@ Namespace DX
                     Next
 
                     ' Two triangles per quad between this ring and the next, with vertex i+1
-                    ' wrapping to 1 after ccc. For example, pt1 = 1 and i = 12 give (24, 1, 12)
+                    ' wrapping to 1 after ccc. For example, pt1 = 1 and i = 12 give (12, 1, 24)
                     ' and (1, 13, 24) in slots 1, 2, 3.
                     If pt1 <> numPnts Then
                         For i = 1 To modStrRebar.ccc
                             NumberTriangles = NumberTriangles + 1
-                            Connectivity(NumberTriangles, 3) = i + (pt1 - 1) * modStrRebar.ccc
+                            Connectivity(NumberTriangles, 1) = i + (pt1 - 1) * modStrRebar.ccc
                             Connectivity(NumberTriangles, 2) = i + 1 + (pt1 - 1) * modStrRebar.ccc
                             If i + 1 > modStrRebar.ccc Then Connectivity(NumberTriangles, 2) = 1 + (pt1 - 1) * modStrRebar.ccc
-                            Connectivity(NumberTriangles, 1) = i + pt1 * modStrRebar.ccc
+                            Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.ccc
                             NumberTriangles = NumberTriangles + 1
                             Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.ccc
                             Connectivity(NumberTriangles, 2) = i + 1 + pt1 * modStrRebar.ccc
@@ -426,7 +426,7 @@ Namespace DX
                 ' as tested below. Otherwise it is the path-plane normal, and failing that global
                 ' Z. The first column is direction × reference, so it is perpendicular to both.
                 Dim vector2 As Vector3
-                If x1 = x2 And y1 <> y2 And z1 < z2 Then
+                If x1 = x2 And y1 <> y2 And z1 <> z2 Then
                     vector2 = New Vector3(1, 0, 0)
                 ElseIf y1 = y2 And x1 <> x2 And z1 <> z2 Then
                     vector2 = New Vector3(0, 1, 0)
