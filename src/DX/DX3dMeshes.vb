@@ -232,7 +232,7 @@ Public Class DX3dMeshes
         Next
         ' The flags Position, Normal and Diffuse must match the PositionNormalColored layout
         ' written below.
-        Msh = New Mesh(NumberVerts * 3, NumberVerts, MeshFlags.Managed, VertexFormats.Normal Or VertexFormats.Position Or VertexFormats.Diffuse, m_D3DDev)
+        Msh = New Mesh(NumberFaces, NumberVerts, MeshFlags.Managed, VertexFormats.Normal Or VertexFormats.Position Or VertexFormats.Diffuse, m_D3DDev)
         Using vb As VertexBuffer = Msh.VertexBuffer
             ' A size of 0 locks the whole buffer.
             Dim gs As GraphicsStream = vb.Lock(0, 0, 0)
