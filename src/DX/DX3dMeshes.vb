@@ -54,10 +54,10 @@ Public Class DX3dMeshes
 
 
         RotationMatrix = Microsoft.DirectX.Matrix.Identity
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
-        RotationMatrix = Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
-        ReturnMatrix = Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
+        RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
+        ReturnMatrix = RotationMatrix * Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
 
         Return ReturnMatrix
 
@@ -102,7 +102,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -126,7 +126,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -151,7 +151,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -176,7 +176,7 @@ Public Class DX3dMeshes
         Msh.ComputeNormals()
 
         m_Data.Add(Msh)
-        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rz, Ry, Rz))
+        m_Matrix.Add(RotateThenTranslateMatrix(Ux, UY, Uz, Rx, Ry, Rz))
         m_Material.Add(CreateMaterial(clr))
 
         Return m_Data.Count
@@ -232,7 +232,7 @@ Public Class DX3dMeshes
         Next
         ' The flags Position, Normal and Diffuse must match the PositionNormalColored layout
         ' written below.
-        Msh = New Mesh(NumberVerts * 3, NumberVerts, MeshFlags.Managed, VertexFormats.Normal Or VertexFormats.Position Or VertexFormats.Diffuse, m_D3DDev)
+        Msh = New Mesh(NumberFaces, NumberVerts, MeshFlags.Managed, VertexFormats.Normal Or VertexFormats.Position Or VertexFormats.Diffuse, m_D3DDev)
         Using vb As VertexBuffer = Msh.VertexBuffer
             ' A size of 0 locks the whole buffer.
             Dim gs As GraphicsStream = vb.Lock(0, 0, 0)
