@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports SAPFEFRWrap
-Imports ZENLELIX.ZENLELIXCommon.CommonUtils
 Imports System.Windows.Forms
 Imports System.Threading
 Imports Microsoft.DirectX

@@ -6,8 +6,6 @@ Imports Microsoft.DirectX.Direct3D
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.Windows.Forms
-Imports ZENLELIX.ZENLELIXCommon.Utilities
-Imports ZENLELIX.ZENLELIXCommon.cZENLELIX
 Imports System.Math
 Namespace DX
 Partial Public Class cGraphicsDX

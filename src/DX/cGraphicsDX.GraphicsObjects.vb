@@ -19,12 +19,8 @@ Imports System.Windows.Forms
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 
-Imports ZENLELIX.Geometry
-Imports ZENLELIX.MathUtility
-Imports ZENLELIX.Translators.Sap2000V18.FileOperations2007
 
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.ZENLELIXCommon.Interfaces
 Imports System.Threading
 
 #End Region ' Imports Statements

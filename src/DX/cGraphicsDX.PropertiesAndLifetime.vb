@@ -8,9 +8,6 @@ Imports System.Math
 Imports System.Drawing
 Imports System.Collections.Generic
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.MathUtility
-Imports ZENLELIX.MathUtility.MathUtility
-Imports AETMath = ZENLELIX.MathUtility.MathUtility
 
 Namespace DX
     Partial Public Class cGraphicsDX

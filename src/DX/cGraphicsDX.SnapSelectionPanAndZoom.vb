@@ -1,7 +1,5 @@
-Imports ZENLELIX.ExtendedTemplates.GraphicsDX
 Imports ZENLELIX.ExtendedTemplates.DX
 Imports System.Math
-Imports SharpDX.Direct3D11
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 Imports System.Runtime.InteropServices

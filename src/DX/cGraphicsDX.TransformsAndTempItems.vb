@@ -1,4 +1,3 @@
-Imports ZENLELIX.ExtendedTemplates.NAUtilDX
 Imports System.Drawing.Imaging
 Imports System.Drawing
 Imports System.Windows.Forms

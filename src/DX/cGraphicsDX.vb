@@ -2,8 +2,6 @@ Imports ZENLELIX.ZENLELIXCommon
 Imports System.Drawing
 Imports System.Math
 Imports System.Collections.Generic
-Imports ZENLELIX.ZENLELIXBuilder
-Imports ZENLELIX.CSINABase
 Imports Microsoft.DirectX
 
 
