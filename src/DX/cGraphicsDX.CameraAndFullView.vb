@@ -11,7 +11,6 @@ Imports ZENLELIX.ExtendedTemplates.DX
 
 Namespace DX
     Partial Public Class cGraphicsDX
-        Implements IDisposable
 
         '---------------------------------------------------------Dx Declarations
 

@@ -6,7 +6,6 @@ Imports System.Drawing
 
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
 #Region " D3D Support "
 

@@ -9,7 +9,6 @@ Imports System.Windows.Forms
 Imports System.Math
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
     'stereoscopic 3d variables
 

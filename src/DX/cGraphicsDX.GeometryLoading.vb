@@ -7,7 +7,6 @@ Imports System.Drawing
 
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
     ''' <summary>
     ''' Sets the drawing rectangle in pixels, in the device's render-target coordinates.

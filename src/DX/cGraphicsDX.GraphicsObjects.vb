@@ -28,7 +28,6 @@ Imports System.Threading
 Namespace DX
 
     Partial Public Class cGraphicsDX
-        Implements IDisposable
 
 #Region "Declarations and Constructors"
 

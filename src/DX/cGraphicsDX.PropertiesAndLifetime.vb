@@ -11,7 +11,6 @@ Imports ZENLELIX.ZENLELIXCommon
 
 Namespace DX
     Partial Public Class cGraphicsDX
-        Implements IDisposable
         Property ToolDrawingMouseIsMoving() As Boolean
             Get
                 Return m_ToolDrawingMouseMoviung

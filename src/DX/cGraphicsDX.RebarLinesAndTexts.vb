@@ -8,7 +8,6 @@ Imports Microsoft.DirectX.Direct3D
 
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
 #Region "Members"
 

@@ -6,7 +6,6 @@ Imports System.Runtime.InteropServices
 
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
 
 #Region "FPS Conversions"

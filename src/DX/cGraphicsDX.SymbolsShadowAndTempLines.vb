@@ -10,7 +10,6 @@ Imports Microsoft.DirectX.Direct3D
 
 Namespace DX
     Partial Public Class cGraphicsDX
-        Implements IDisposable
 
 #Region "SYMBOL TEXT"
         ''' <summary>

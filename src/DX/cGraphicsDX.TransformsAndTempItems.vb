@@ -11,7 +11,6 @@ imports ZENLELIX.ExtendedTemplates.DX
 
 Namespace DX
 Partial Public Class cGraphicsDX
-    Implements IDisposable
 
     ''' <summary>
     ''' Moves the eye along the eye-focus line by one 1.05 step, keeping the focus fixed.
