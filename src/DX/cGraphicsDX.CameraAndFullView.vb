@@ -163,7 +163,6 @@ Namespace DX
         ''' </summary>
         Public Function GetSuitableEyeDistanceFromFocus(ByRef NearDistance As Single) As Single
 
-            Dim LteenBy2 As Single
             Dim diff As Single
 
             diff = m_StructureSize.GetDiagonal()

@@ -403,7 +403,7 @@ Partial Public Class cGraphicsDX
     End Sub
     Private Function Render() As Boolean
         'this Render function will only render the 3d objects
-        Dim i, j As Integer
+        Dim i As Integer
 
         'reset the world transform
         Dim id As Microsoft.DirectX.Matrix

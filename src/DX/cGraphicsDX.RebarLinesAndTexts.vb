@@ -19,21 +19,17 @@ Partial Public Class cGraphicsDX
         ' Builds one vertex buffer per rebar from its triangle mesh, colored and lit unless
         ' DxShowRebarTexture is set, then rebuilds vbLine from RebarPolyPoints. Index 0 of Rebar
         ' and of every buffer built here is left unused.
-        Dim nip, ni, ne, i1, n, col As Integer
+        Dim n, col As Integer
         Dim X(), Y(), z() As Double
         Dim nx() As Double = {}
         Dim ny() As Double = {}
         Dim nz() As Double = {}
         Dim Mval(,) As Integer
-        Dim VtxRebarColored() As CustomVertex.PositionColored
         Dim VtxRebarTexture() As CustomVertex.PositionNormalTextured
         Dim VtxRebarColoredLight() As CustomVertex.PositionNormalColored
-        Dim nx1(), ny1(), nz1(), dx, dy, dz, dxm, dym, dzm, uv As Double
-        Dim uw, uh As Double
-        Dim uu, uH2, uW2, UH23, uW23, uH20, uW20 As Double
+        Dim dx, dy, dz, uv As Double
+        Dim uH2, uW2, UH23, uW23, uH20, uW20 As Double
         Dim nn, ntmp As Integer
-        Dim utmp As Integer
-        Dim HeightMax As Double
 
         UBound(Rebar)
         Try
@@ -179,18 +175,14 @@ Partial Public Class cGraphicsDX
     Private Sub LoadGeometryTendonTriangles()
         ' This uses the same layout as the colored rebar path: 1-based tendons and three slots per
         ' triangle from slot 1. There is no Try here, so a failing mesh propagates to the caller.
-        Dim nip, ni, ne, i1, n, col As Integer
+        Dim n, col As Integer
         Dim X(), Y(), z() As Double
         Dim nx() As Double = {}
         Dim ny() As Double = {}
         Dim nz() As Double = {}
         Dim Mval(,) As Integer
         Dim VtxRebarColoredLight() As CustomVertex.PositionNormalColored
-        Dim nx1(), ny1(), nz1(), dx, dy, dz, dxm, dym, dzm, uv As Double
-        Dim uu, uH2, uW2, UH23, uW23, uH20, uW20 As Double
-        Dim uH21, uW21, uH22, uW22 As Double
-        Dim nn, ntmp As Integer
-        Dim utmp As Integer
+        Dim ntmp As Integer
 
         ' NumberTendonTriangles is not resized here and must already cover every tendon index.
         ReDim vbTendonTriangle(UBound(Tendon))
@@ -255,12 +247,8 @@ Partial Public Class cGraphicsDX
         Dim i As Integer
         Dim n As Integer
         Dim c As Integer
-        Dim lx As Double
-        Dim ly As Double
-        Dim lz As Double
         Dim L As Double = 0
         Dim iLenPoints As Integer
-        Dim vline As CustomVertex.TransformedColored()
         Dim cll As Integer
         Dim maxInd As Integer
         Dim x1 As Double
@@ -336,9 +324,7 @@ Partial Public Class cGraphicsDX
     Private Function DottedLine(ByVal sx1 As Double, sy1 As Double, sz1 As Double, sx2 As Double, sy2 As Double, _
                                 sz2 As Double, ByVal cll As Integer, ByRef vline() As CustomVertex.TransformedColored, ByRef tot As Integer) As Boolean
         Dim ix1 As Double
-        Dim iy1 As Double
         Dim ix2 As Double
-        Dim iy2 As Double
         Dim L As Double
         Dim i As Double
         Dim x3 As Double

@@ -112,7 +112,6 @@ Namespace DX
                     If DrawIt Then
                         Dim Angle3 As Double
                         Dim ElementTheta As Double
-                        Dim TextTheta As Double
                         Dim Theta As Double
                         ' Atan2 of the upward-turned screen difference gives an angle in the range
                         ' -π to π.
@@ -426,7 +425,6 @@ Namespace DX
         End Sub
 
         Public Function DrawTempLinesBounding() As Boolean
-            Dim n As Integer
             Dim TransparentLevel As Integer = 255
 
             ' The box always has 12 edges: four vertical edges, then four on the bottom face at
@@ -643,7 +641,7 @@ Namespace DX
         ''' Draws the temporary lines. It returns False when there are none.
         ''' </summary>
         Public Function DrawTempLines() As Boolean
-            Dim n As Integer, i As Integer
+            Dim n As Integer
             Dim n1 As Integer = DXNumberTempLines
             If n1 = 0 Then Return False
             Dim Coord() As Direct3D.CustomVertex.TransformedColored
