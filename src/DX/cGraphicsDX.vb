@@ -10,7 +10,7 @@ Namespace DX
 Partial Public Class cGraphicsDX
 	Implements IDisposable
 
-    Public Const ccc As Integer = 24 'maximum number of colors
+    Public Const MaxColors As Integer = 24 'maximum number of colors
 
     Public WithEvents m_D3DDev As Microsoft.DirectX.Direct3D.Device
     Dim m_D3DHelp As Microsoft.DirectX.Direct3D.D3DX
