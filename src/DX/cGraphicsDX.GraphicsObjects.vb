@@ -45,11 +45,11 @@ Namespace DX
         Private Function DrawScreenAxes() As Boolean
             'preserve
             Dim ncount As Integer = 0
-            ' num is the line count passed to DrawPrimitives. The buffer gets num * 2 + 1 vertices
+            ' lineCount is passed to DrawPrimitives. The buffer gets lineCount * 2 + 1 vertices
             ' because index 0 is left unused and drawing starts at vertex 1.
-            Dim num As Integer = 15
+            Dim lineCount As Integer = 15
             If vbAxesLines IsNot Nothing Then vbAxesLines.Dispose()
-            vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (num * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
+            vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (lineCount * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
             ' Offsets 0, 0 lock the whole buffer. Slots are filled from index 1 upward.
             Dim verts() As CustomVertex.TransformedColored = vbAxesLines.Lock(0, 0)
             Dim color1 As System.Drawing.Color
@@ -206,7 +206,7 @@ Namespace DX
             m_D3DDev.RenderState.AlphaBlendEnable = True
             m_D3DDev.RenderState.AntiAliasedLineEnable = True
             ' Start vertex 1 matches the unused slot 0 in the buffer.
-            m_D3DDev.DrawPrimitives(PrimitiveType.LineList, 1, num)
+            m_D3DDev.DrawPrimitives(PrimitiveType.LineList, 1, lineCount)
             m_D3DDev.RenderState.AlphaBlendEnable = False
             m_D3DDev.RenderState.AntiAliasedLineEnable = False
 
