@@ -388,8 +388,8 @@ Namespace DX
 
             Dim DoAnimation As Integer = 1
 
-            DXPreviousCurrentDX = CSng(m_DX)
-            DXPreviousCurrentDY = CSng(m_DY)
+            DXPreviousCurrentDX = m_DX
+            DXPreviousCurrentDY = m_DY
             DXPreviousEye = m_Eye
             DXPreviousFocus = m_Focus
 
@@ -442,8 +442,8 @@ Namespace DX
         Public Function MoveFocus(ByVal InX As Double, ByVal InY As Double, ByVal InZ As Double, Optional ByVal DoAnimation As Boolean = True) As Boolean
 
             ' The snapshot is taken before anything changes, for a later zoom back.
-            m_DXPreviousCurrentDX = CSng(m_DX)
-            m_DXPreviousCurrentDY = CSng(m_DY)
+            m_DXPreviousCurrentDX = m_DX
+            m_DXPreviousCurrentDY = m_DY
             m_DXPreviousEye = m_Eye
             m_DXPreviousFocus = m_Focus
 
@@ -483,8 +483,8 @@ Namespace DX
         ''' change are kept in the m_DXPrevious fields for zoom back.
         ''' </summary>
         Public Function PerformFullView(ByRef initialDistance As Double, Optional ByVal DoAnimation As Boolean = True) As Boolean
-            m_DXPreviousCurrentDX = CSng(m_DX)
-            m_DXPreviousCurrentDY = CSng(m_DY)
+            m_DXPreviousCurrentDX = m_DX
+            m_DXPreviousCurrentDY = m_DY
             m_DXPreviousEye = m_Eye
             m_DXPreviousFocus = m_Focus
 
