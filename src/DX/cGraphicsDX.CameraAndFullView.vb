@@ -590,8 +590,8 @@ Namespace DX
         ''' the full-zoom projection uses.
         ''' </summary>
         Public Function FindCurrentDistLRTB(ByRef picDX As PictureBox, ByRef dist As Single, ByRef l As Single, ByRef r As Single, ByRef t As Single, ByRef b As Single) As Boolean
-            Dim LTenBy2, dxProjTemp, dyProjTemp, ZoomWidthTemp, ZoomHeightTemp As Single
-            dist = GetSuitableEyeDistanceFromFocus(LTenBy2) 'ok
+            Dim nearDist, dxProjTemp, dyProjTemp, ZoomWidthTemp, ZoomHeightTemp As Single
+            dist = GetSuitableEyeDistanceFromFocus(nearDist) 'ok
             If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
                 Dim OrthoZoomFactorTemp As Double = Me.ZoomFactorX
                 ' Multiplying and dividing by the width cancel, so the offset is DXProjection

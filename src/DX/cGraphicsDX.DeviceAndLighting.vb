@@ -703,11 +703,11 @@ failure:
 
         Dim m_Dist As Single = CSng(Math.Sqrt((m_Eye.X - m_Focus.X) ^ 2 + (m_Eye.Y - m_Focus.Y) ^ 2 + (m_Eye.Z - m_Focus.Z) ^ 2))
 
-        Dim htm As Single = 1.0
+        Dim nearDist As Single = 1.0
         ' If the eye sits on the focus the distance is 0, which cannot serve as the far plane. A
         ' fallback distance is taken instead.
         If m_Dist = 0 Then
-            m_Dist = GetSuitableEyeDistanceFromFocus(htm)
+            m_Dist = GetSuitableEyeDistanceFromFocus(nearDist)
         End If
 
         'check
@@ -745,9 +745,9 @@ failure:
             End If
             m_D3DDev.Transform.Projection = Matrix.OrthoOffCenterRH(leftRect, rightRect, bottomRect, topRect, 0.1, m_Dist)
         Else
-            GetProjectionMatrixValuesFor3D(rTarget2.Height, rTarget2.Width, leftRect, rightRect, topRect, bottomRect, htm)
+            GetProjectionMatrixValuesFor3D(rTarget2.Height, rTarget2.Width, leftRect, rightRect, topRect, bottomRect, nearDist)
 
-            m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(leftRect, rightRect, bottomRect, topRect, htm, m_Dist)
+            m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(leftRect, rightRect, bottomRect, topRect, nearDist, m_Dist)
         End If
         ' World units per pixel. For example, a width of 24 over 800 pixels gives 0.03.
         m_ZoomFactor = (-leftRect + rightRect) / rTarget2.Width

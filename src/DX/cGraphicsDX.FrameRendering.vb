@@ -162,7 +162,7 @@ Partial Public Class cGraphicsDX
 
         Dim Right2 As Microsoft.DirectX.Vector3
         Dim lookdir As Microsoft.DirectX.Vector3
-        Dim VVV As Microsoft.DirectX.Vector3
+        Dim zAxis As Microsoft.DirectX.Vector3
 
         Dim viewMatrix As Microsoft.DirectX.Matrix
         Dim projectionMatrix As Microsoft.DirectX.Matrix
@@ -170,11 +170,11 @@ Partial Public Class cGraphicsDX
 
         ' Calculate the appropriate viewing frustum
         lookdir = New Microsoft.DirectX.Vector3(m_Focus.X - m_Eye.X, m_Focus.Y - m_Eye.Y, m_Focus.Z - m_Eye.Z)
-        VVV = New Microsoft.DirectX.Vector3(0, 0, 1)
+        zAxis = New Microsoft.DirectX.Vector3(0, 0, 1)
         ' The right vector is perpendicular to the view direction and the Z axis. When the view
         ' direction is parallel to Z, that cross product is zero, so the Y axis is used instead,
         ' as GetCameraVector does for the views that look down Z.
-        Right2 = Microsoft.DirectX.Vector3.Cross(lookdir, VVV)
+        Right2 = Microsoft.DirectX.Vector3.Cross(lookdir, zAxis)
         If Right2.Length = 0 Then Right2 = Microsoft.DirectX.Vector3.Cross(lookdir, New Microsoft.DirectX.Vector3(0, 1, 0))
         'calculate the unit Right vector
         Right2.Normalize()

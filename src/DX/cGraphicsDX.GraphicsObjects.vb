@@ -63,15 +63,15 @@ Namespace DX
 
             ' A second screen point 100 pixels to the right, at the same depth, measures how much
             ' world length 100 pixels covers at the current zoom.
-            Dim oo As Vector3 = New Vector3(200.0F, rTarget2.Height - 100, 0.5F)
-            oo.Unproject(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World) 'next point to find out how much to multiply
+            Dim nextPoint As Vector3 = New Vector3(200.0F, rTarget2.Height - 100, 0.5F)
+            nextPoint.Unproject(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World) 'next point to find out how much to multiply
             Dim xx As Double
 
             ' xx is the world length of those 100 pixels, so each axis is drawn about 100 pixels
             ' long whatever the zoom. For example, if 100 pixels span 2.5 units, each axis is 2.5
             ' units long, its barbs start at 2/3 of that (about 1.67), and they sit xx / 12 (about
             ' 0.21) off the axis.
-            xx = (AxesCenter - oo).Length
+            xx = (AxesCenter - nextPoint).Length
             AxesCenterX = New Vector3(AxesCenter.X + xx, AxesCenter.Y, AxesCenter.Z)
             AxesCenterY = New Vector3(AxesCenter.X, (AxesCenter.Y + xx), AxesCenter.Z)
             AxesCenterZ = New Vector3(AxesCenter.X, (AxesCenter.Y), (AxesCenter.Z + xx))
