@@ -175,7 +175,7 @@ Partial Public Class cGraphicsDX
         vbCube.Unlock()
 
         ' TRANSPARENT BOX...
-        Dim myTransparentColor As Drawing.Color = Drawing.Color.FromArgb(100, 128, m_FPSProfileSpeed, 128)
+        Dim myTransparentColor As Drawing.Color = Drawing.Color.FromArgb(100, 128, 200, 128)
         Dim myTransparentColorArgb As Int32 = myTransparentColor.ToArgb
 
         ' Twenty-four vertices, four per face, one group for each of the six faces of the box.
@@ -227,7 +227,7 @@ Partial Public Class cGraphicsDX
     ''' LoadGeometrySamplesForTesting, so both must be changed together to keep them alike.
     ''' </summary>
     Private Sub LoadGeometryTransparentTriangles()
-        Dim myTransparentColor As Drawing.Color = Drawing.Color.FromArgb(100, 128, m_FPSProfileSpeed, 128)
+        Dim myTransparentColor As Drawing.Color = Drawing.Color.FromArgb(100, 128, 200, 128)
         Dim myTransparentColorArgb As Int32 = myTransparentColor.ToArgb
 
         vbTransparent = New VertexBuffer( _

@@ -54,7 +54,7 @@ Namespace DX
             Dim verts() As CustomVertex.TransformedColored = vbAxesLines.Lock(0, 0)
             Dim color1 As System.Drawing.Color
             Dim color_argb As Integer
-            Dim speed As Integer = m_FPSProfileSpeed
+            Dim alpha As Integer = 200
 
             ' The screen point (100, Height - 100) at depth 0.5 is unprojected into world space,
             ' giving the triad origin in model coordinates.
@@ -121,7 +121,7 @@ Namespace DX
             AxesCenter = New Vector3(100.0F, rTarget2.Height - 100, 0.5F)
 
             ncount = 0
-            color1 = ConvertIntegerToColor(RGB(255, 0, 0), speed)
+            color1 = ConvertIntegerToColor(RGB(255, 0, 0), alpha)
             color_argb = System.Drawing.Color.Red.ToArgb
 
             ' Each axis takes 10 vertices as 5 line pairs: origin to tip, then each of the four
@@ -147,7 +147,7 @@ Namespace DX
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenterX.X, AxesCenterX.Y, AxesCenterX.Z, 1.0F, color_argb)
 
-            color1 = ConvertIntegerToColor(RGB(0, 255, 0), speed)
+            color1 = ConvertIntegerToColor(RGB(0, 255, 0), alpha)
             color_argb = System.Drawing.Color.Green.ToArgb
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenter.X, AxesCenter.Y, AxesCenter.Z, 1.0F, color_argb)
@@ -170,7 +170,7 @@ Namespace DX
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenterY.X, AxesCenterY.Y, AxesCenterY.Z, 1.0F, color_argb)
 
-            color1 = ConvertIntegerToColor(RGB(0, 0, 255), speed)
+            color1 = ConvertIntegerToColor(RGB(0, 0, 255), alpha)
             color_argb = System.Drawing.Color.Blue.ToArgb
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenter.X, AxesCenter.Y, AxesCenter.Z, 1.0F, color_argb)
@@ -230,11 +230,11 @@ Namespace DX
             Dim color_argb3 As Integer
             Dim i3DTrianglesUpdated As Integer
             Dim icount As Integer
-            Dim speedp As Integer = m_FPSProfileSpeed
+            Dim alpha1 As Integer = 200
 
-            Dim speedp2 As Integer = m_FPSProfileSpeed
+            Dim alpha2 As Integer = 200
 
-            Dim speedp3 As Integer = m_FPSProfileSpeed
+            Dim alpha3 As Integer = 200
             i3DTrianglesUpdated = DXNumberTempTriangles
 
             ' With no triangles, nothing is created or drawn and the function returns False.
@@ -258,13 +258,13 @@ Namespace DX
                 Next j
 
                 ' Each vertex gets its own colour, so one triangle can shade across three colours.
-                color1 = ConvertIntegerToColor(DXTempTriangles(19, I), speedp)
+                color1 = ConvertIntegerToColor(DXTempTriangles(19, I), alpha1)
                 color_argb = color1.ToArgb
 
-                color2 = ConvertIntegerToColor(DXTempTriangles(20, I), speedp2)
+                color2 = ConvertIntegerToColor(DXTempTriangles(20, I), alpha2)
                 color_argb2 = color2.ToArgb
 
-                color3 = ConvertIntegerToColor(DXTempTriangles(21, I), speedp3)
+                color3 = ConvertIntegerToColor(DXTempTriangles(21, I), alpha3)
                 color_argb3 = color3.ToArgb
 
                 icount = icount + 1

@@ -563,7 +563,7 @@ Partial Public Class cGraphicsDX
                                        ByVal Angle As Double, ByVal Justified As String) As Boolean
 
         Dim ScaleTrans As Matrix
-        Dim alphaclr As Integer = m_FPSProfileSpeed
+        Dim alphaclr As Integer = 200
         ' An alpha of 200 out of 255 keeps snap text translucent.
         Dim col As System.Drawing.Color = ConvertIntegerToColor(clr, alphaclr)
 
