@@ -216,7 +216,7 @@ Namespace DX
 
             ' In views 3 and 4 the focus sits at ModelDatum and the eye straight above it along
             ' +Z, at least 0.75 of the model diagonal away.
-            If m_OrthoView = 3 Or m_OrthoView = 4 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
 
                 iFocus.Z = ModelDatum
                 initialDistance = Math.Max(m_StructureSize.GetDiagonal() * 0.75, initialDistance)
@@ -234,7 +234,7 @@ Namespace DX
                 End If
             End If
 
-            If m_OrthoView = 3 Or m_OrthoView = 4 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
                 iFocus.Z = ModelDatum
                 iEye.X = iFocus.X
                 iEye.Y = iFocus.Y
@@ -325,7 +325,7 @@ Namespace DX
 
 
 
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                 ' The 1.2 factor leaves a 10% margin on each side: x from 0 to 10 gives dx = 12,
                 ' so l = -6 and r = 6.
                 Dim dx As Double = (-m_StructureSize.xMin + m_StructureSize.xMax) * 1.2
@@ -563,7 +563,7 @@ Namespace DX
                     Dim Local_Pmatrix As Matrix
                     ' Must choose the same projection kind as CalculatepMatrixForFullZoom, or the
                     ' last animated frame will not match the final view.
-                    If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+                    If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                         Local_Pmatrix = Matrix.OrthoOffCenterRH(l, r, b, t, 0.1, dist)
                     Else
                         Local_Pmatrix = Matrix.PerspectiveOffCenterRH(l, r, b, t, 1, dist)
@@ -592,7 +592,7 @@ Namespace DX
         Public Function FindCurrentDistLRTB(ByRef picDX As PictureBox, ByRef dist As Single, ByRef l As Single, ByRef r As Single, ByRef t As Single, ByRef b As Single) As Boolean
             Dim nearDist, dxProjTemp, dyProjTemp, ZoomWidthTemp, ZoomHeightTemp As Single
             dist = GetSuitableEyeDistanceFromFocus(nearDist) 'ok
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                 Dim OrthoZoomFactorTemp As Double = Me.ZoomFactorX
                 ' Multiplying and dividing by the width cancel, so the offset is DXProjection
                 ' itself, used as a fraction of the picture size.
@@ -653,7 +653,7 @@ Namespace DX
         ''' </summary>
         Public Function GetCameraVector() As Vector3
             Dim result As Vector3
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or IsUserPlaneWithAxes Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or IsUserPlaneWithAxes Then
                 If Not IsUserPlaneWithAxes Then
                     result = New Vector3(0, 1, 0)
                 End If

@@ -266,7 +266,7 @@ Partial Public Class cGraphicsDX
         Dim l_ZoomFactor As Double
         l_DistFocusFarPlane = GetSuitableEyeDistanceFromFocus(l_DistFocusEye)
         ''=------ Build Projection
-        If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+        If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
             l_ZoomFactor = ZoomFactorX
             ' The pan is kept as a fraction of the picture size, and the drag in pixels is added
             ' to it. With width 800, DXProjection 0.1 and a 40-pixel drag to the right, DxFact is
@@ -389,7 +389,7 @@ Partial Public Class cGraphicsDX
         Dim BmLim As Single
         Dim ZoomFact As Double
         ZoomFact = ZoomFactorX
-        If m_OrthoView = 3 Or m_OrthoView = 4 Then
+        If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
             DxFact = DXProjection
             DyFact = DyProjection
             RtLim = (-(PicDx.Width) / 2 - (DxFact * PicDx.Width))
@@ -461,7 +461,7 @@ Partial Public Class cGraphicsDX
         DXPreviousCurrentDY = DyFact
         ''=========================
         ''======= Check if Ortho View
-        If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+        If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
             PerformZoomWindowOrtho(picDx, Sx1, Sy1, Sx2, Sy2, w, h)
             Return True
         Else
@@ -520,7 +520,7 @@ Partial Public Class cGraphicsDX
         m_DXPreviousCurrentDY = DyFact
         ''=========================
         ''======= Check if Ortho View
-        If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+        If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
             PerformZoomWindowOrtho(picDx, Sx1, Sy1, Sx2, Sy2, w, h)
             Return True
         Else

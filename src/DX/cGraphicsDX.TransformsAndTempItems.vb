@@ -56,7 +56,7 @@ Partial Public Class cGraphicsDX
             newViewMatrix = LookAt(eye, Focus)
             ChangeView(newViewMatrix)
 
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                 ZoomFactor = m_ZoomFactor
 
                 neweyedist = GetSuitableEyeDistanceFromFocus(Nothing)

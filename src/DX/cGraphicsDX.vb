@@ -433,7 +433,7 @@ Partial Public Class cGraphicsDX
             m_D3DDev.RenderState.Lighting = True
 
             ' Views 3 and 4 get black ambient light; all other views get a uniform grey of 94.
-            If m_OrthoView = 3 Or m_OrthoView = 4 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
                 m_D3DDev.RenderState.Ambient = System.Drawing.Color.FromArgb(0, 0, 0)
             Else
                 m_D3DDev.RenderState.Ambient = System.Drawing.Color.FromArgb(94, 94, 94)
@@ -631,7 +631,7 @@ Partial Public Class cGraphicsDX
         ' The projection is orthographic for views 3 and 4, or when the aperture angle is zero.
         ' The inner m_OrthoView = 0 branch can therefore be reached only with a zero aperture
         ' angle.
-        If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+        If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
             ' Each extent gets 20% padding, e.g. xMin -5 and xMax 5 give Xlen 12.
             Dim Xlen As Double = (-m_StructureSize.xMin + m_StructureSize.xMax) * 1.2
             Dim Ylen As Double = (-m_StructureSize.yMin + m_StructureSize.yMax) * 1.2
