@@ -733,15 +733,10 @@ failure:
                 'center the view of the structure to the screen
 
 
-                Dim myL As Double = -myX / 2
-                Dim myR As Double = myX / 2
-                Dim myT As Double = myY / 2
-                Dim myB As Double = -myY / 2
-
-                leftRect = CSng(myL)
-                rightRect = CSng(myR)
-                topRect = CSng(myT)
-                bottomRect = CSng(myB)
+                leftRect = CSng(-myX / 2)
+                rightRect = CSng(myX / 2)
+                topRect = CSng(myY / 2)
+                bottomRect = CSng(-myY / 2)
             End If
             m_D3DDev.Transform.Projection = Matrix.OrthoOffCenterRH(leftRect, rightRect, bottomRect, topRect, 0.1, m_Dist)
         Else

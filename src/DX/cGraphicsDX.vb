@@ -668,14 +668,10 @@ Partial Public Class cGraphicsDX
                 Else
                     ' This volume follows only the model's padded X and Y extents, not the
                     ' control's aspect ratio.
-                    Dim myLeft As Double = -Xlen / 2
-                    Dim myRight As Double = Xlen / 2
-                    Dim myTop As Double = Ylen / 2
-                    Dim myBottom As Double = -Ylen / 2
-                    Left = myLeft
-                    Right = myRight
-                    Top = myTop
-                    Bottom = myBottom
+                    Left = -Xlen / 2
+                    Right = Xlen / 2
+                    Top = Ylen / 2
+                    Bottom = -Ylen / 2
                 End If
 
 
