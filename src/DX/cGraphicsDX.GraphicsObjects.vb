@@ -29,14 +29,6 @@ Namespace DX
 
     Partial Public Class cGraphicsDX
 
-#Region "Declarations and Constructors"
-
-#Region "Graphics Objects"
-
-#End Region ' Graphics Objects
-
-#End Region ' Declarations and Constructors
-
         ''' <summary>
         ''' Draws a fixed-size X/Y/Z triad near the lower-left corner of the view. It reads the
         ''' current Projection, View and World transforms, so call it after they are set for the
