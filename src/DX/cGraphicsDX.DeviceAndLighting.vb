@@ -508,24 +508,24 @@ Partial Public Class cGraphicsDX
         mzoom2 = CSng(myh * Target.Width / Target.Height)
 
         'With frustrum = 2*width and height
-        Dim m_Left As Single
-        Dim m_Right As Single
-        Dim m_Top As Single
-        Dim m_Bottom As Single
+        Dim frustumLeft As Single
+        Dim frustumRight As Single
+        Dim frustumTop As Single
+        Dim frustumBottom As Single
 
 
         ' The bounds describe the frustum at unit distance. Their ratio equals the target's width
         ' over height.
-        m_Left = CSng(-1.0 / myh)
-        m_Right = CSng(1.0 / myh)
-        m_Top = CSng(1.0 / mzoom2)
-        m_Bottom = -CSng(1.0 / mzoom2)
+        frustumLeft = CSng(-1.0 / myh)
+        frustumRight = CSng(1.0 / myh)
+        frustumTop = CSng(1.0 / mzoom2)
+        frustumBottom = -CSng(1.0 / mzoom2)
 
-        Dim m_NearDist As Single
-        Dim m_FarDist As Single
-        m_FarDist = GetSuitableEyeDistanceFromFocus(m_NearDist)
+        Dim nearDist As Single
+        Dim farDist As Single
+        farDist = GetSuitableEyeDistanceFromFocus(nearDist)
 
-        m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(m_Left, m_Right, m_Bottom, m_Top, m_NearDist, m_FarDist)
+        m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(frustumLeft, frustumRight, frustumBottom, frustumTop, nearDist, farDist)
 
         'Set to identity matrix
         m_D3DDev.Transform.World = Matrix.Identity
@@ -701,13 +701,13 @@ failure:
 
     Public Function ChangeProjectAndViewMatrix() As Boolean
 
-        Dim m_Dist As Single = CSng(Math.Sqrt((m_Eye.X - m_Focus.X) ^ 2 + (m_Eye.Y - m_Focus.Y) ^ 2 + (m_Eye.Z - m_Focus.Z) ^ 2))
+        Dim eyeDist As Single = CSng(Math.Sqrt((m_Eye.X - m_Focus.X) ^ 2 + (m_Eye.Y - m_Focus.Y) ^ 2 + (m_Eye.Z - m_Focus.Z) ^ 2))
 
         Dim nearDist As Single = 1.0
         ' If the eye sits on the focus the distance is 0, which cannot serve as the far plane. A
         ' fallback distance is taken instead.
-        If m_Dist = 0 Then
-            m_Dist = GetSuitableEyeDistanceFromFocus(nearDist)
+        If eyeDist = 0 Then
+            eyeDist = GetSuitableEyeDistanceFromFocus(nearDist)
         End If
 
         'check
@@ -738,11 +738,11 @@ failure:
                 topRect = CSng(myY / 2)
                 bottomRect = CSng(-myY / 2)
             End If
-            m_D3DDev.Transform.Projection = Matrix.OrthoOffCenterRH(leftRect, rightRect, bottomRect, topRect, 0.1, m_Dist)
+            m_D3DDev.Transform.Projection = Matrix.OrthoOffCenterRH(leftRect, rightRect, bottomRect, topRect, 0.1, eyeDist)
         Else
             GetProjectionMatrixValuesFor3D(rTarget2.Height, rTarget2.Width, leftRect, rightRect, topRect, bottomRect, nearDist)
 
-            m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(leftRect, rightRect, bottomRect, topRect, nearDist, m_Dist)
+            m_D3DDev.Transform.Projection = Matrix.PerspectiveOffCenterRH(leftRect, rightRect, bottomRect, topRect, nearDist, eyeDist)
         End If
         ' World units per pixel. For example, a width of 24 over 800 pixels gives 0.03.
         m_ZoomFactor = (-leftRect + rightRect) / rTarget2.Width

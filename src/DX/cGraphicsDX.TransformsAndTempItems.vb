@@ -21,8 +21,8 @@ Partial Public Class cGraphicsDX
         Dim tmpdisteye As Double
         Dim newsetup As Matrix
         Dim neweyedist As Double
-        Dim m_DX_old As Single
-        Dim m_DY_old As Single
+        Dim oldDX As Single
+        Dim oldDY As Single
         Dim l_width As Single
         Dim l_iwidth As Single
         Dim l_height As Single
@@ -62,21 +62,21 @@ Partial Public Class cGraphicsDX
                 neweyedist = GetSuitableEyeDistanceFromFocus(Nothing)
                 ' Whatever GetSuitableEyeDistanceFromFocus leaves in m_DX and m_DY is overwritten
                 ' with the values used to build this projection.
-                m_DX_old = m_DX
-                m_DY_old = m_DY
+                oldDX = m_DX
+                oldDY = m_DY
                 ' The orthographic box is the viewport size in pixels scaled by ZoomFactor and
                 ' shifted by the pan offsets. For example, Width 800, ZoomFactor 0.5 and m_DX 0.1
                 ' give left -240 and right 160. A positive m_DX moves the box left, and a positive
                 ' m_DY moves it up.
-                l_iwidth = (-Width / 2) * ZoomFactor - m_DX_old * Width * ZoomFactor
-                l_width = Width / 2 * ZoomFactor - m_DX_old * Width * ZoomFactor
-                l_height = (Height / 2) * ZoomFactor + m_DY_old * Height * ZoomFactor
-                l_iheight = (-Height / 2) * ZoomFactor + m_DY_old * Height * ZoomFactor
+                l_iwidth = (-Width / 2) * ZoomFactor - oldDX * Width * ZoomFactor
+                l_width = Width / 2 * ZoomFactor - oldDX * Width * ZoomFactor
+                l_height = (Height / 2) * ZoomFactor + oldDY * Height * ZoomFactor
+                l_iheight = (-Height / 2) * ZoomFactor + oldDY * Height * ZoomFactor
 
                 newsetup = Matrix.OrthoOffCenterRH(l_iwidth, l_width, l_iheight, l_height, 0.1, neweyedist)
                 ChangeProjection(newsetup)
-                m_DX = m_DX_old
-                m_DY = m_DY_old
+                m_DX = oldDX
+                m_DY = oldDY
             End If
 
             m_Eye = eye
