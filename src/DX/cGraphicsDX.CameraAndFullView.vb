@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports SAPFEFRWrap
-Imports ZENLELIX.ZENLELIXCommon.CommonUtils
 Imports System.Windows.Forms
 Imports System.Threading
 Imports Microsoft.DirectX
@@ -13,7 +11,6 @@ Imports ZENLELIX.ExtendedTemplates.DX
 
 Namespace DX
     Partial Public Class cGraphicsDX
-        Implements IDisposable
 
         '---------------------------------------------------------Dx Declarations
 
@@ -166,7 +163,6 @@ Namespace DX
         ''' </summary>
         Public Function GetSuitableEyeDistanceFromFocus(ByRef NearDistance As Single) As Single
 
-            Dim LteenBy2 As Single
             Dim diff As Single
 
             diff = m_StructureSize.GetDiagonal()
@@ -220,7 +216,7 @@ Namespace DX
 
             ' In views 3 and 4 the focus sits at ModelDatum and the eye straight above it along
             ' +Z, at least 0.75 of the model diagonal away.
-            If m_OrthoView = 3 Or m_OrthoView = 4 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
 
                 iFocus.Z = ModelDatum
                 initialDistance = Math.Max(m_StructureSize.GetDiagonal() * 0.75, initialDistance)
@@ -238,7 +234,7 @@ Namespace DX
                 End If
             End If
 
-            If m_OrthoView = 3 Or m_OrthoView = 4 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Then
                 iFocus.Z = ModelDatum
                 iEye.X = iFocus.X
                 iEye.Y = iFocus.Y
@@ -329,7 +325,7 @@ Namespace DX
 
 
 
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                 ' The 1.2 factor leaves a 10% margin on each side: x from 0 to 10 gives dx = 12,
                 ' so l = -6 and r = 6.
                 Dim dx As Double = (-m_StructureSize.xMin + m_StructureSize.xMax) * 1.2
@@ -392,8 +388,8 @@ Namespace DX
 
             Dim DoAnimation As Integer = 1
 
-            DXPreviousCurrentDX = CSng(m_DX)
-            DXPreviousCurrentDY = CSng(m_DY)
+            DXPreviousCurrentDX = m_DX
+            DXPreviousCurrentDY = m_DY
             DXPreviousEye = m_Eye
             DXPreviousFocus = m_Focus
 
@@ -446,8 +442,8 @@ Namespace DX
         Public Function MoveFocus(ByVal InX As Double, ByVal InY As Double, ByVal InZ As Double, Optional ByVal DoAnimation As Boolean = True) As Boolean
 
             ' The snapshot is taken before anything changes, for a later zoom back.
-            m_DXPreviousCurrentDX = CSng(m_DX)
-            m_DXPreviousCurrentDY = CSng(m_DY)
+            m_DXPreviousCurrentDX = m_DX
+            m_DXPreviousCurrentDY = m_DY
             m_DXPreviousEye = m_Eye
             m_DXPreviousFocus = m_Focus
 
@@ -487,8 +483,8 @@ Namespace DX
         ''' change are kept in the m_DXPrevious fields for zoom back.
         ''' </summary>
         Public Function PerformFullView(ByRef initialDistance As Double, Optional ByVal DoAnimation As Boolean = True) As Boolean
-            m_DXPreviousCurrentDX = CSng(m_DX)
-            m_DXPreviousCurrentDY = CSng(m_DY)
+            m_DXPreviousCurrentDX = m_DX
+            m_DXPreviousCurrentDY = m_DY
             m_DXPreviousEye = m_Eye
             m_DXPreviousFocus = m_Focus
 
@@ -567,7 +563,7 @@ Namespace DX
                     Dim Local_Pmatrix As Matrix
                     ' Must choose the same projection kind as CalculatepMatrixForFullZoom, or the
                     ' last animated frame will not match the final view.
-                    If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+                    If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                         Local_Pmatrix = Matrix.OrthoOffCenterRH(l, r, b, t, 0.1, dist)
                     Else
                         Local_Pmatrix = Matrix.PerspectiveOffCenterRH(l, r, b, t, 1, dist)
@@ -594,9 +590,9 @@ Namespace DX
         ''' the full-zoom projection uses.
         ''' </summary>
         Public Function FindCurrentDistLRTB(ByRef picDX As PictureBox, ByRef dist As Single, ByRef l As Single, ByRef r As Single, ByRef t As Single, ByRef b As Single) As Boolean
-            Dim LTenBy2, dxProjTemp, dyProjTemp, ZoomWidthTemp, ZoomHeightTemp As Single
-            dist = GetSuitableEyeDistanceFromFocus(LTenBy2) 'ok
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            Dim nearDist, dxProjTemp, dyProjTemp, ZoomWidthTemp, ZoomHeightTemp As Single
+            dist = GetSuitableEyeDistanceFromFocus(nearDist) 'ok
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or m_AperAngle = 0 Then
                 Dim OrthoZoomFactorTemp As Double = Me.ZoomFactorX
                 ' Multiplying and dividing by the width cancel, so the offset is DXProjection
                 ' itself, used as a fraction of the picture size.
@@ -657,7 +653,7 @@ Namespace DX
         ''' </summary>
         Public Function GetCameraVector() As Vector3
             Dim result As Vector3
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or IsUserPlaneWithAxes Then
+            If m_OrthoView = eOrtho.ISO Or m_OrthoView = eOrtho.ISO2 Or IsUserPlaneWithAxes Then
                 If Not IsUserPlaneWithAxes Then
                     result = New Vector3(0, 1, 0)
                 End If

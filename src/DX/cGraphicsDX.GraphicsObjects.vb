@@ -19,12 +19,8 @@ Imports System.Windows.Forms
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 
-Imports ZENLELIX.Geometry
-Imports ZENLELIX.MathUtility
-Imports ZENLELIX.Translators.Sap2000V18.FileOperations2007
 
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.ZENLELIXCommon.Interfaces
 Imports System.Threading
 
 #End Region ' Imports Statements
@@ -32,15 +28,6 @@ Imports System.Threading
 Namespace DX
 
     Partial Public Class cGraphicsDX
-        Implements IDisposable
-
-#Region "Declarations and Constructors"
-
-#Region "Graphics Objects"
-
-#End Region ' Graphics Objects
-
-#End Region ' Declarations and Constructors
 
         ''' <summary>
         ''' Draws a fixed-size X/Y/Z triad near the lower-left corner of the view. It reads the
@@ -50,16 +37,16 @@ Namespace DX
         Private Function DrawScreenAxes() As Boolean
             'preserve
             Dim ncount As Integer = 0
-            ' num is the line count passed to DrawPrimitives. The buffer gets num * 2 + 1 vertices
+            ' lineCount is passed to DrawPrimitives. The buffer gets lineCount * 2 + 1 vertices
             ' because index 0 is left unused and drawing starts at vertex 1.
-            Dim num As Integer = 15
+            Dim lineCount As Integer = 15
             If vbAxesLines IsNot Nothing Then vbAxesLines.Dispose()
-            vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (num * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
+            vbAxesLines = New Direct3D.VertexBuffer(GetType(CustomVertex.TransformedColored), (lineCount * 2) + 1, m_D3DDev, Direct3D.Usage.None, Direct3D.VertexFormats.Diffuse Or Direct3D.VertexFormats.Transformed, Direct3D.Pool.Managed)
             ' Offsets 0, 0 lock the whole buffer. Slots are filled from index 1 upward.
             Dim verts() As CustomVertex.TransformedColored = vbAxesLines.Lock(0, 0)
             Dim color1 As System.Drawing.Color
             Dim color_argb As Integer
-            Dim speed As Integer = m_FPSProfileSpeed
+            Dim alpha As Integer = 200
 
             ' The screen point (100, Height - 100) at depth 0.5 is unprojected into world space,
             ' giving the triad origin in model coordinates.
@@ -68,15 +55,15 @@ Namespace DX
 
             ' A second screen point 100 pixels to the right, at the same depth, measures how much
             ' world length 100 pixels covers at the current zoom.
-            Dim oo As Vector3 = New Vector3(200.0F, rTarget2.Height - 100, 0.5F)
-            oo.Unproject(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World) 'next point to find out how much to multiply
+            Dim nextPoint As Vector3 = New Vector3(200.0F, rTarget2.Height - 100, 0.5F)
+            nextPoint.Unproject(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World) 'next point to find out how much to multiply
             Dim xx As Double
 
             ' xx is the world length of those 100 pixels, so each axis is drawn about 100 pixels
             ' long whatever the zoom. For example, if 100 pixels span 2.5 units, each axis is 2.5
             ' units long, its barbs start at 2/3 of that (about 1.67), and they sit xx / 12 (about
             ' 0.21) off the axis.
-            xx = (AxesCenter - oo).Length
+            xx = (AxesCenter - nextPoint).Length
             AxesCenterX = New Vector3(AxesCenter.X + xx, AxesCenter.Y, AxesCenter.Z)
             AxesCenterY = New Vector3(AxesCenter.X, (AxesCenter.Y + xx), AxesCenter.Z)
             AxesCenterZ = New Vector3(AxesCenter.X, (AxesCenter.Y), (AxesCenter.Z + xx))
@@ -126,7 +113,7 @@ Namespace DX
             AxesCenter = New Vector3(100.0F, rTarget2.Height - 100, 0.5F)
 
             ncount = 0
-            color1 = ConvertIntegerToColor(RGB(255, 0, 0), speed)
+            color1 = ConvertIntegerToColor(RGB(255, 0, 0), alpha)
             color_argb = System.Drawing.Color.Red.ToArgb
 
             ' Each axis takes 10 vertices as 5 line pairs: origin to tip, then each of the four
@@ -152,7 +139,7 @@ Namespace DX
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenterX.X, AxesCenterX.Y, AxesCenterX.Z, 1.0F, color_argb)
 
-            color1 = ConvertIntegerToColor(RGB(0, 255, 0), speed)
+            color1 = ConvertIntegerToColor(RGB(0, 255, 0), alpha)
             color_argb = System.Drawing.Color.Green.ToArgb
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenter.X, AxesCenter.Y, AxesCenter.Z, 1.0F, color_argb)
@@ -175,7 +162,7 @@ Namespace DX
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenterY.X, AxesCenterY.Y, AxesCenterY.Z, 1.0F, color_argb)
 
-            color1 = ConvertIntegerToColor(RGB(0, 0, 255), speed)
+            color1 = ConvertIntegerToColor(RGB(0, 0, 255), alpha)
             color_argb = System.Drawing.Color.Blue.ToArgb
             ncount += 1
             verts(ncount) = New CustomVertex.TransformedColored(AxesCenter.X, AxesCenter.Y, AxesCenter.Z, 1.0F, color_argb)
@@ -211,7 +198,7 @@ Namespace DX
             m_D3DDev.RenderState.AlphaBlendEnable = True
             m_D3DDev.RenderState.AntiAliasedLineEnable = True
             ' Start vertex 1 matches the unused slot 0 in the buffer.
-            m_D3DDev.DrawPrimitives(PrimitiveType.LineList, 1, num)
+            m_D3DDev.DrawPrimitives(PrimitiveType.LineList, 1, lineCount)
             m_D3DDev.RenderState.AlphaBlendEnable = False
             m_D3DDev.RenderState.AntiAliasedLineEnable = False
 
@@ -235,11 +222,11 @@ Namespace DX
             Dim color_argb3 As Integer
             Dim i3DTrianglesUpdated As Integer
             Dim icount As Integer
-            Dim speedp As Integer = m_FPSProfileSpeed
+            Dim alpha1 As Integer = 200
 
-            Dim speedp2 As Integer = m_FPSProfileSpeed
+            Dim alpha2 As Integer = 200
 
-            Dim speedp3 As Integer = m_FPSProfileSpeed
+            Dim alpha3 As Integer = 200
             i3DTrianglesUpdated = DXNumberTempTriangles
 
             ' With no triangles, nothing is created or drawn and the function returns False.
@@ -263,13 +250,13 @@ Namespace DX
                 Next j
 
                 ' Each vertex gets its own colour, so one triangle can shade across three colours.
-                color1 = ConvertIntegerToColor(DXTempTriangles(19, I), speedp)
+                color1 = ConvertIntegerToColor(DXTempTriangles(19, I), alpha1)
                 color_argb = color1.ToArgb
 
-                color2 = ConvertIntegerToColor(DXTempTriangles(20, I), speedp2)
+                color2 = ConvertIntegerToColor(DXTempTriangles(20, I), alpha2)
                 color_argb2 = color2.ToArgb
 
-                color3 = ConvertIntegerToColor(DXTempTriangles(21, I), speedp3)
+                color3 = ConvertIntegerToColor(DXTempTriangles(21, I), alpha3)
                 color_argb3 = color3.ToArgb
 
                 icount = icount + 1
