@@ -439,7 +439,7 @@ Namespace DX
         End If
 
 
-        Dim A, B, C, Alenght, g, h, Bdis As Double
+        Dim A, B, Alenght, g, h, Bdis As Double
         'Find Perpendicular Distance
 
         A = xj - XI

@@ -4,7 +4,6 @@ Imports ZENLELIX.ZENLELIXCommon
 Imports SAP2000v18
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
-Imports SharpDX.Direct3D11
 Imports SharpDX
 
 Namespace DX
