@@ -50,16 +50,13 @@ Public Class DX3dMeshes
     Private Function RotateThenTranslateMatrix(ByVal Ux As Single, ByVal UY As Single, ByVal Uz As Single, ByVal Rx As Single, ByVal Ry As Single, ByVal Rz As Single) As Matrix
 
         Dim RotationMatrix As Matrix
-        Dim ReturnMatrix As Matrix
 
 
         RotationMatrix = Microsoft.DirectX.Matrix.Identity
         RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
         RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
         RotationMatrix = RotationMatrix * Microsoft.DirectX.Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)
-        ReturnMatrix = RotationMatrix * Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
-
-        Return ReturnMatrix
+        Return RotationMatrix * Microsoft.DirectX.Matrix.Translation(Ux, UY, Uz)
 
     End Function
 

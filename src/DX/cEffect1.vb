@@ -74,7 +74,6 @@ Namespace DX
       'Set effect parameters.
 
       Dim matViewProjection As Matrix = world * view * projection
-      Dim matWorld As Matrix = Matrix.Identity
 
       'save parameters use to draw each object
       eff1.SetValue(h_matViewProjection, matViewProjection)
@@ -141,11 +140,8 @@ Namespace DX
     End Sub
 
     Private Function CreateTexture2D(ByRef dev As Device, ByVal filename As String) As Texture
-      Dim tex As Texture
       'Load texture from file.
-      tex = TextureLoader.FromFile(dev, filename)
-
-      Return tex
+      Return TextureLoader.FromFile(dev, filename)
     End Function
 
     Private Function EffectDX(ByRef dev As Device, ByVal pathFile As String, ByRef errmsg As String) As Effect

@@ -156,7 +156,7 @@ Public Class cGraphicsMeshCollection
             Const FVF = CustomVertex.PositionNormalColored.Format
             Dim Mesh As Mesh
 
-            Mesh = New Mesh(CInt(NumberFaces), CInt(NumberVerts), MeshFlags.Managed, FVF, m_D3DDev)
+            Mesh = New Mesh(NumberFaces, NumberVerts, MeshFlags.Managed, FVF, m_D3DDev)
 
             Dim g As GraphicsStream
             Using vb As VertexBuffer = Mesh.VertexBuffer
@@ -222,7 +222,7 @@ Public Class cGraphicsMeshCollection
 
         Const FVF = CustomVertex.PositionNormalColored.Format
         Dim Mesh As Mesh
-        Mesh = New Mesh(CInt(intNumberOfMeshes), CInt(TotalTris), MeshFlags.Managed, FVF, m_D3DDev)
+        Mesh = New Mesh(intNumberOfMeshes, TotalTris, MeshFlags.Managed, FVF, m_D3DDev)
         Dim g As GraphicsStream
         Using vb As VertexBuffer = Mesh.VertexBuffer
             g = vb.Lock(0, 0, 0)
@@ -272,11 +272,9 @@ Public Class cGraphicsMeshCollection
     End Function
 
     Public Function SetRotateThenTranslateMatrix(ByVal Ux As Single, ByVal UY As Single, ByVal Uz As Single, ByVal Rx As Single, ByVal Ry As Single, ByVal Rz As Single) As Matrix
-        Dim BuildMat As Matrix
         Dim xmat As Matrix
         Dim ymat As Matrix
         Dim zmat As Matrix
-        BuildMat = Matrix.Identity
         xmat = Matrix.RotationAxis(New Vector3(1, 0, 0), Rx)
         ymat = Matrix.RotationAxis(New Vector3(0, 1, 0), Ry)
         zmat = Matrix.RotationAxis(New Vector3(0, 0, 1), Rz)

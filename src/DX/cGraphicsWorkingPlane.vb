@@ -149,7 +149,6 @@ Public Class cGraphicsWorkingPlane
     Public Function FindIntersectionOfLineWithPlane(ByVal Px1 As Double, ByVal pY1 As Double, ByVal Pz1 As Double, ByVal Px2 As Double, ByVal Py2 As Double, ByVal Pz2 As Double, ByRef OutPx As Double, ByRef outPy As Double, ByRef outPz As Double) As Boolean
         Dim factor As Double
         Dim denom As Double
-        Dim _result As Boolean
         ' denom is N . (P1-P2). Zero means the line is parallel to the plane or the normal is
         ' zero.
         denom = ConstA * (Px1 - Px2) + ConstB * (pY1 - Py2) + ConstC * (Pz1 - Pz2)
@@ -164,8 +163,7 @@ Public Class cGraphicsWorkingPlane
         Else
             Return False
         End If
-        _result = True
-        Return _result
+        Return True
 
     End Function
     Public Function TransformFromGlobalToScreen(ByVal Inx As Double, ByVal InY As Double, ByVal InZ As Double, ByRef Xp As Double, ByRef Yp As Double, ByRef Zp As Double, ByRef Hp As Double) As Boolean

@@ -67,14 +67,12 @@ Namespace DX
             Dim Vectorfromplane As New Vector3(0, 0, 0)
             Dim FinalPoint As New Vector3(0, 0, 0)
             'subtract the Points
-            Dim length As Double
             Dim Root As Double
             Dim Length2 As Double
             Dim t As Double
             Vectorfromplane.X = Point.X - PlanePoint.X
             Vectorfromplane.Y = Point.Y - PlanePoint.Y
             Vectorfromplane.Z = Point.Z - PlanePoint.Z
-            length = Vectorfromplane.Length()
             Root = -Vector3.Dot(PlaneNormal, Vectorfromplane)
             Length2 = Vector3.Dot(PlaneNormal, PlaneNormal)
             t = Root / Length2
