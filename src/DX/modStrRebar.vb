@@ -23,10 +23,8 @@ Namespace DX
     Module modStrRebar
         ''' <summary>
         ''' Vertex count of every ring around the bar path; the mesh needs 12*numPnts+2 vertices.
-        ''' The middle-ring buffers are sized with a literal 12, so that must change together with
-        ''' this.
         ''' </summary>
-        Public Const ccc As Integer = 12
+        Public Const PointsPerRing As Integer = 12
         ''' <summary>
         ''' Direction angle of (xDiff, yDiff) in radians, from 0 up to 2*Pi. For example, (-1, 1)
         ''' gives 3*Pi/4. (0, 0) passes through both special cases and returns 0. The arguments are
@@ -170,7 +168,7 @@ Namespace DX
             End Function
 
             ''' <summary>
-            ''' Builds a closed tube with one ring of ccc vertices per path point, plus two cap
+            ''' Builds a closed tube with one ring of PointsPerRing vertices per path point, plus two cap
             ''' centres at NumberPoints-1 (start) and NumberPoints (end). All output arrays are
             ''' 1-based. Needs numPnts &gt;= 2, because with one point the first ring reads x(2).
             ''' For example, 3 points give 38 vertices and 72 triangles.
@@ -188,7 +186,7 @@ Namespace DX
                 Dim p3 As New Vector3(0, 0, 0)
                 Dim foundPlaneNormal As Boolean = False
                 Dim stepX, stepY, stepZ As Double
-                NumberPoints = numPnts * ccc + 2
+                NumberPoints = numPnts * PointsPerRing + 2
                 ReDim outX(NumberPoints)
                 ReDim outy(NumberPoints)
                 ReDim outZ(NumberPoints)
@@ -197,7 +195,7 @@ Namespace DX
                 ReDim nz(NumberPoints)
                 ' Side triangles take two per ring vertex per segment. The extra 24 are the two
                 ' 12-triangle end-cap fans.
-                NumberTriangles = (numPnts - 1) * ccc * 2 + 24
+                NumberTriangles = (numPnts - 1) * PointsPerRing * 2 + 24
                 ReDim Connectivity(NumberTriangles, 3)
                 ' Takes the normal of the plane through the first non-collinear triple of points.
                 ' If every triple is collinear, or there are fewer than 3 points, it stays the
@@ -240,12 +238,12 @@ Namespace DX
                             stepY = (y(pt1) - y(pt1 - 1)) / dist
                             stepZ = (z(pt1) - z(pt1 - 1)) / dist
                         End If
-                        ReDim px(12)
-                        ReDim py(12)
-                        ReDim pz(12)
+                        ReDim px(modStrRebar.PointsPerRing)
+                        ReDim py(modStrRebar.PointsPerRing)
+                        ReDim pz(modStrRebar.PointsPerRing)
                         Dim index As Integer
-                        For i = 1 To modStrRebar.ccc
-                            index = modStrRebar.ccc * (pt1 - 2) + i
+                        For i = 1 To modStrRebar.PointsPerRing
+                            index = modStrRebar.PointsPerRing * (pt1 - 2) + i
                             Dim RayStart As New Vector3(outX(index), outy(index), outZ(index))
                             Dim RayEnd As New Vector3(outX(index) + (stepX * dist), outy(index) + (stepY * dist), outZ(index) + (stepZ * dist))
                             Dim p12 As New Vector3(0, 0, 0)
@@ -266,15 +264,15 @@ Namespace DX
                         ' segment.
                         PointRadius = 1
                         T = FindTMatrix(x(pt1), y(pt1), z(pt1), x(pt1 + 1), y(pt1 + 1), z(pt1 + 1), PlaneNormal)
-                        CreatePointAroundCenter(x(pt1), y(pt1), z(pt1), T, radius * PointRadius, modStrRebar.ccc, px, py, pz)
+                        CreatePointAroundCenter(x(pt1), y(pt1), z(pt1), T, radius * PointRadius, modStrRebar.PointsPerRing, px, py, pz)
                     ElseIf pt1 = numPnts Then
                         PointRadius = 1
                         T = FindTMatrix(x(pt1 - 1), y(pt1 - 1), z(pt1 - 1), x(pt1), y(pt1), z(pt1), PlaneNormal)
-                        CreatePointAroundCenter(x(pt1), y(pt1), z(pt1), T, radius * PointRadius, modStrRebar.ccc, px, py, pz)
+                        CreatePointAroundCenter(x(pt1), y(pt1), z(pt1), T, radius * PointRadius, modStrRebar.PointsPerRing, px, py, pz)
                     End If
                     Dim index1 As Integer
-                    For i = 1 To modStrRebar.ccc
-                        index1 = modStrRebar.ccc * (pt1 - 1) + i
+                    For i = 1 To modStrRebar.PointsPerRing
+                        index1 = modStrRebar.PointsPerRing * (pt1 - 1) + i
                         outX(index1) = px(i)
                         outy(index1) = py(i)
                         outZ(index1) = pz(i)
@@ -284,36 +282,36 @@ Namespace DX
                     ' Normals point from the path point to each vertex; a vertex that coincides
                     ' with the path point keeps a zero normal. At middle rings they run to the
                     ' projected vertex, not perpendicular to a segment.
-                    For i = 1 To modStrRebar.ccc
+                    For i = 1 To modStrRebar.PointsPerRing
                         l = Math.Sqrt((px(i) - x(pt1)) ^ 2 + (py(i) - y(pt1)) ^ 2 + (pz(i) - z(pt1)) ^ 2)
                         If l > 0 Then
                             dirX = (px(i) - x(pt1)) / l
                             dirY = (py(i) - y(pt1)) / l
                             dirZ = (pz(i) - z(pt1)) / l
-                            nx(modStrRebar.ccc * (pt1 - 1) + i) = dirX
-                            ny(modStrRebar.ccc * (pt1 - 1) + i) = dirY
-                            nz(modStrRebar.ccc * (pt1 - 1) + i) = dirZ
+                            nx(modStrRebar.PointsPerRing * (pt1 - 1) + i) = dirX
+                            ny(modStrRebar.PointsPerRing * (pt1 - 1) + i) = dirY
+                            nz(modStrRebar.PointsPerRing * (pt1 - 1) + i) = dirZ
                         End If
 
 
                     Next
 
                     ' Two triangles per quad between this ring and the next, with vertex i+1
-                    ' wrapping to 1 after ccc. For example, pt1 = 1 and i = 12 give (12, 1, 24)
+                    ' wrapping to 1 after PointsPerRing. For example, pt1 = 1 and i = 12 give (12, 1, 24)
                     ' and (1, 13, 24) in slots 1, 2, 3.
                     If pt1 <> numPnts Then
-                        For i = 1 To modStrRebar.ccc
+                        For i = 1 To modStrRebar.PointsPerRing
                             NumberTriangles = NumberTriangles + 1
-                            Connectivity(NumberTriangles, 1) = i + (pt1 - 1) * modStrRebar.ccc
-                            Connectivity(NumberTriangles, 2) = i + 1 + (pt1 - 1) * modStrRebar.ccc
-                            If i + 1 > modStrRebar.ccc Then Connectivity(NumberTriangles, 2) = 1 + (pt1 - 1) * modStrRebar.ccc
-                            Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.ccc
+                            Connectivity(NumberTriangles, 1) = i + (pt1 - 1) * modStrRebar.PointsPerRing
+                            Connectivity(NumberTriangles, 2) = i + 1 + (pt1 - 1) * modStrRebar.PointsPerRing
+                            If i + 1 > modStrRebar.PointsPerRing Then Connectivity(NumberTriangles, 2) = 1 + (pt1 - 1) * modStrRebar.PointsPerRing
+                            Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.PointsPerRing
                             NumberTriangles = NumberTriangles + 1
-                            Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.ccc
-                            Connectivity(NumberTriangles, 2) = i + 1 + pt1 * modStrRebar.ccc
-                            If i + 1 > modStrRebar.ccc Then Connectivity(NumberTriangles, 2) = 1 + pt1 * modStrRebar.ccc
-                            Connectivity(NumberTriangles, 1) = i + 1 + (pt1 - 1) * modStrRebar.ccc
-                            If i + 1 > modStrRebar.ccc Then Connectivity(NumberTriangles, 1) = 1 + (pt1 - 1) * modStrRebar.ccc
+                            Connectivity(NumberTriangles, 3) = i + pt1 * modStrRebar.PointsPerRing
+                            Connectivity(NumberTriangles, 2) = i + 1 + pt1 * modStrRebar.PointsPerRing
+                            If i + 1 > modStrRebar.PointsPerRing Then Connectivity(NumberTriangles, 2) = 1 + pt1 * modStrRebar.PointsPerRing
+                            Connectivity(NumberTriangles, 1) = i + 1 + (pt1 - 1) * modStrRebar.PointsPerRing
+                            If i + 1 > modStrRebar.PointsPerRing Then Connectivity(NumberTriangles, 1) = 1 + (pt1 - 1) * modStrRebar.PointsPerRing
                         Next
 
                     End If
@@ -325,14 +323,14 @@ Namespace DX
                         outX(NumberPoints - 1) = x(pt1)
                         outy(NumberPoints - 1) = y(pt1)
                         outZ(NumberPoints - 1) = z(pt1)
-                        For i = 1 To modStrRebar.ccc
+                        For i = 1 To modStrRebar.PointsPerRing
 
-                            Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + i, 3) = NumberPoints - 1
-                            Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + i, 2) = i + (pt1 - 1) * modStrRebar.ccc
-                            If i <> modStrRebar.ccc Then
-                                Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + i, 1) = i + 1 + (pt1 - 1) * modStrRebar.ccc
+                            Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + i, 3) = NumberPoints - 1
+                            Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + i, 2) = i + (pt1 - 1) * modStrRebar.PointsPerRing
+                            If i <> modStrRebar.PointsPerRing Then
+                                Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + i, 1) = i + 1 + (pt1 - 1) * modStrRebar.PointsPerRing
                             Else
-                                Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + i, 1) = 1 + (pt1 - 1) * modStrRebar.ccc
+                                Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + i, 1) = 1 + (pt1 - 1) * modStrRebar.PointsPerRing
                             End If
                         Next
 
@@ -343,15 +341,15 @@ Namespace DX
                         outX(NumberPoints) = x(pt1)
                         outy(NumberPoints) = y(pt1)
                         outZ(NumberPoints) = z(pt1)
-                        For i = 1 To modStrRebar.ccc
+                        For i = 1 To modStrRebar.PointsPerRing
 
-                            Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + modStrRebar.ccc + i, 1) = NumberPoints
+                            Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + modStrRebar.PointsPerRing + i, 1) = NumberPoints
 
-                            Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + modStrRebar.ccc + i, 2) = i + (pt1 - 1) * modStrRebar.ccc
-                            If i <> modStrRebar.ccc Then
-                                Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + modStrRebar.ccc + i, 3) = i + 1 + (pt1 - 1) * modStrRebar.ccc
+                            Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + modStrRebar.PointsPerRing + i, 2) = i + (pt1 - 1) * modStrRebar.PointsPerRing
+                            If i <> modStrRebar.PointsPerRing Then
+                                Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + modStrRebar.PointsPerRing + i, 3) = i + 1 + (pt1 - 1) * modStrRebar.PointsPerRing
                             Else
-                                Connectivity((numPnts - 1) * modStrRebar.ccc * 2 + modStrRebar.ccc + i, 3) = 1 + (pt1 - 1) * modStrRebar.ccc
+                                Connectivity((numPnts - 1) * modStrRebar.PointsPerRing * 2 + modStrRebar.PointsPerRing + i, 3) = 1 + (pt1 - 1) * modStrRebar.PointsPerRing
                             End If
                         Next
 
