@@ -194,13 +194,13 @@ Public Class cGraphicsMeshCollection
     ''' With no triangles, nothing is added and the current counter is returned.
     ''' </summary>
     Public Function AddOneMesh(ByVal tTris As ZENLELIX.NAUtil.Gr3D.cGMEntities, ByVal inClr As System.Int32, ByVal inUsePointColor As Boolean, ByVal inUseMetalic As Boolean, Optional ByVal Transparency As Int32 = 255) As Int32
-        Dim intNumberOfMeshes As Int32 = tTris.Count
+        Dim intNumberOfTriangles As Int32 = tTris.Count
         ' Caps the triangle count so that every vertex index fits in a Short. For example, 10922
         ' triangles need 10922 * 3 = 32766 vertices, so the highest index is 32765, below 32767.
         ' Triangles beyond the cap are dropped.
-        If intNumberOfMeshes >= 10922 Then intNumberOfMeshes = 10922
-        Dim TotalTris As Int32 = intNumberOfMeshes * 3
-        If intNumberOfMeshes = 0 Then Return m_CurrentIndex
+        If intNumberOfTriangles >= 10922 Then intNumberOfTriangles = 10922
+        Dim TotalVerts As Int32 = intNumberOfTriangles * 3
+        If intNumberOfTriangles = 0 Then Return m_CurrentIndex
         ' Coordinates are multiplied by the reciprocal of xApp.CordFactor. For example, a factor
         ' of 1000 turns 2500 into 2.5.
         Dim CordFactor As Double = 1 / xApp.CordFactor
@@ -208,9 +208,9 @@ Public Class cGraphicsMeshCollection
         Dim i As Int32
 
         Dim p As Int16()
-        ReDim p(3 * intNumberOfMeshes - 1)
+        ReDim p(3 * intNumberOfTriangles - 1)
         Dim v As Int32 = 0
-        For i = 1 To intNumberOfMeshes
+        For i = 1 To intNumberOfTriangles
             ' Triangle i uses vertices 3(i-1), 3(i-1)+1 and 3(i-1)+2, matching the write order in
             ' the vertex loop below.
             Dim SelectIndex As Int32 = (i - 1) * 3
@@ -222,11 +222,11 @@ Public Class cGraphicsMeshCollection
 
         Const FVF = CustomVertex.PositionNormalColored.Format
         Dim Mesh As Mesh
-        Mesh = New Mesh(intNumberOfMeshes, TotalTris, MeshFlags.Managed, FVF, m_D3DDev)
+        Mesh = New Mesh(intNumberOfTriangles, TotalVerts, MeshFlags.Managed, FVF, m_D3DDev)
         Dim g As GraphicsStream
         Using vb As VertexBuffer = Mesh.VertexBuffer
             g = vb.Lock(0, 0, 0)
-            For i = 1 To intNumberOfMeshes
+            For i = 1 To intNumberOfTriangles
                 ' tTris is read from 1, and every entry must be a cGMTriangle or the cast throws.
                 Dim Triangle As ZENLELIX.NAUtil.Gr3D.cGMTriangle = DirectCast(tTris(i), ZENLELIX.NAUtil.Gr3D.cGMTriangle)
                 ' At full opacity each vertex uses either its own colour or inClr. Below 255, each
@@ -262,7 +262,7 @@ Public Class cGraphicsMeshCollection
 
         ib = DirectCast(Mesh.LockIndexBuffer(GetType(Short), 0, New Integer() {Mesh.NumberFaces * 3}), Short())
 
-        For i = 0 To 3 * intNumberOfMeshes - 1
+        For i = 0 To 3 * intNumberOfTriangles - 1
             ib(i) = p(i)
         Next
         Mesh.UnlockIndexBuffer()
@@ -389,10 +389,10 @@ Public Class cGraphicsMeshCollection
             Else
 
                 Dim SomethingOutside As Boolean = False
-                Dim iii As CustomVertex.PositionNormalColored() = CType(m.LockVertexBuffer(GetType(CustomVertex.PositionNormalColored), 0, New Integer() {m.NumberVertices}), CustomVertex.PositionNormalColored())
+                Dim vertices As CustomVertex.PositionNormalColored() = CType(m.LockVertexBuffer(GetType(CustomVertex.PositionNormalColored), 0, New Integer() {m.NumberVertices}), CustomVertex.PositionNormalColored())
                 For jj = 0 To m.NumberVertices - 1
                     IsCompletelyContained = False
-                    Dim Vect As New Vector3(iii(jj).X, iii(jj).Y, iii(jj).Z)
+                    Dim Vect As New Vector3(vertices(jj).X, vertices(jj).Y, vertices(jj).Z)
                     Vect.Project(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World)
                     ' x bounds are inclusive and y bounds are strict, so a vertex lying exactly on
                     ' the top or bottom edge does not count as inside.
@@ -410,13 +410,13 @@ Public Class cGraphicsMeshCollection
                 If Not IsCompletelyContained AndAlso Not ContainOrTouch Then
 
                     Dim tindex As Int16() = CType(m.LockIndexBuffer(GetType(Int16), 0, New Integer() {m.NumberFaces * 3}), Int16())
-                    If MeshLinesSelectionWindowIntersection(m, Minx, Miny, Maxx, Maxy, iii, tindex) Then
+                    If MeshLinesSelectionWindowIntersection(m, Minx, Miny, Maxx, Maxy, vertices, tindex) Then
                         IsCompletelyContained = True
                     End If
                     m.UnlockIndexBuffer()
                 End If
 
-                ' Unlocked after the edge test, because iii is a view of this locked buffer.
+                ' Unlocked after the edge test, because vertices is a view of this locked buffer.
                 m.UnlockVertexBuffer()
 
                 If IsCompletelyContained AndAlso Not ContainOrTouch Then
@@ -434,19 +434,20 @@ Public Class cGraphicsMeshCollection
 
     ''' <summary>
     ''' Tests each triangle's three projected edges against the four rectangle sides and stops at
-    ''' the first crossing. ii holds the vertices and iii holds the 0-based indices, three per face.
+    ''' the first crossing. vertices holds the mesh vertices and faceIndices holds the 0-based
+    ''' indices, three per face.
     ''' </summary>
-    Private Function MeshLinesSelectionWindowIntersection(ByVal m As Mesh, ByVal xmin As Single, ByVal ymin As Single, ByVal xmax As Single, ByVal ymax As Single, ByVal ii As CustomVertex.PositionNormalColored(), ByVal iii As Int16()) As Boolean
+    Private Function MeshLinesSelectionWindowIntersection(ByVal m As Mesh, ByVal xmin As Single, ByVal ymin As Single, ByVal xmax As Single, ByVal ymax As Single, ByVal vertices As CustomVertex.PositionNormalColored(), ByVal faceIndices As Int16()) As Boolean
         Dim LineLineIntersectFound As Boolean = False
         Dim TT As Int32 = 0
         Dim r As Single
         Dim s As Single
         For jj = 0 To (m.NumberFaces * 3) - 1 Step 3
-            Dim V0 As New Vector3(ii(iii(TT)).X, ii(iii(TT)).Y, ii(iii(TT)).Z)
+            Dim V0 As New Vector3(vertices(faceIndices(TT)).X, vertices(faceIndices(TT)).Y, vertices(faceIndices(TT)).Z)
             TT += 1
-            Dim V1 As New Vector3(ii(iii(TT)).X, ii(iii(TT)).Y, ii(iii(TT)).Z)
+            Dim V1 As New Vector3(vertices(faceIndices(TT)).X, vertices(faceIndices(TT)).Y, vertices(faceIndices(TT)).Z)
             TT += 1
-            Dim V2 As New Vector3(ii(iii(TT)).X, ii(iii(TT)).Y, ii(iii(TT)).Z)
+            Dim V2 As New Vector3(vertices(faceIndices(TT)).X, vertices(faceIndices(TT)).Y, vertices(faceIndices(TT)).Z)
             TT += 1
             V0.Project(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World)
             V1.Project(m_D3DDev.Viewport, m_D3DDev.Transform.Projection, m_D3DDev.Transform.View, m_D3DDev.Transform.World)
