@@ -149,15 +149,15 @@ Namespace DX
                         Dim i2 As Integer = i * 3 + 1
                         Dim i3 As Integer = i * 3 + 2
 
-                        Dim tmpppnc = m_PositionNormalColoredVertex.ElementAt(i1).Value
+                        Dim vertex = m_PositionNormalColoredVertex.ElementAt(i1).Value
                         k = k + 1
-                        data1(k) = New CustomVertex.PositionNormalColored(tmpppnc.Position, tmpppnc.Normal, tmpColor.ToArgb)
-                        tmpppnc = m_PositionNormalColoredVertex.ElementAt(i2).Value
+                        data1(k) = New CustomVertex.PositionNormalColored(vertex.Position, vertex.Normal, tmpColor.ToArgb)
+                        vertex = m_PositionNormalColoredVertex.ElementAt(i2).Value
                         k = k + 1
-                        data1(k) = New CustomVertex.PositionNormalColored(tmpppnc.Position, tmpppnc.Normal, tmpColor.ToArgb)
-                        tmpppnc = m_PositionNormalColoredVertex.ElementAt(i3).Value
+                        data1(k) = New CustomVertex.PositionNormalColored(vertex.Position, vertex.Normal, tmpColor.ToArgb)
+                        vertex = m_PositionNormalColoredVertex.ElementAt(i3).Value
                         k = k + 1
-                        data1(k) = New CustomVertex.PositionNormalColored(tmpppnc.Position, tmpppnc.Normal, tmpColor.ToArgb)
+                        data1(k) = New CustomVertex.PositionNormalColored(vertex.Position, vertex.Normal, tmpColor.ToArgb)
 
                     End If
                 Next

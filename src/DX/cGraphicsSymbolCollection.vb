@@ -23,7 +23,7 @@ Namespace DX
         ''' index is a position in key order, not a key from AddOneSymbol, and the two differ after
         ''' removals. A position out of range throws ArgumentOutOfRangeException.
         ''' </summary>
-        Default Public ReadOnly Property CurrentDXText(ByVal index As Integer) As cGraphicsSymbol
+        Default Public ReadOnly Property CurrentSymbol(ByVal index As Integer) As cGraphicsSymbol
             Get
                 Return Me.m_SymbolIndex.ElementAt(index).Value
             End Get

@@ -99,7 +99,7 @@ Public Class cGraphicsWorkingPlane
     Private Function FindPlaneEquation() As Boolean
         Dim L1 As Double
         Dim L2 As Double
-        Dim _flag As Boolean = False
+        Dim frameFound As Boolean = False
 
         Axis1(1) = Point2X - Point1X
         Axis1(2) = Point2Y - Point1Y
@@ -122,10 +122,10 @@ Public Class cGraphicsWorkingPlane
             Axis2(2) = Axis2(2) / L2
             Axis2(3) = Axis2(3) / L2
 
-            _flag = xMath.CrossProduct(Axis1, Axis2, Axis3, 0.000001)
-            If _flag Then
-                _flag = xMath.CrossProduct(Axis3, Axis1, Axis2, 0.000001)
-                If _flag Then
+            frameFound = xMath.CrossProduct(Axis1, Axis2, Axis3, 0.000001)
+            If frameFound Then
+                frameFound = xMath.CrossProduct(Axis3, Axis1, Axis2, 0.000001)
+                If frameFound Then
                     ' T is cleared before filling, so no earlier values survive in it.
                     ReDim T(3, 3)
                     T(1, 1) = Axis1(1)
@@ -144,7 +144,7 @@ Public Class cGraphicsWorkingPlane
         Else
             Return False
         End If
-        Return _flag
+        Return frameFound
     End Function
     Public Function FindIntersectionOfLineWithPlane(ByVal Px1 As Double, ByVal pY1 As Double, ByVal Pz1 As Double, ByVal Px2 As Double, ByVal Py2 As Double, ByVal Pz2 As Double, ByRef OutPx As Double, ByRef outPy As Double, ByRef outPz As Double) As Boolean
         Dim factor As Double

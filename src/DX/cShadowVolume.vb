@@ -71,7 +71,7 @@ Public Class cShadowVolume
         For v = 0 To numFaces - 1 Step 1
             ' Get the three vertex indices of the current face.
             Dim i As Short
-            Dim lightDirection As Microsoft.DirectX.Vector3
+            Dim faceNormal As Microsoft.DirectX.Vector3
             Dim dot As Single
 
             i = vMeshIndices(3 * v + 0)
@@ -83,9 +83,9 @@ Public Class cShadowVolume
             Dim v2 As Microsoft.DirectX.Vector3 = vMeshVertices(e1).p
 
             ' Calculate the direction this face is pointing.
-            lightDirection = Microsoft.DirectX.Vector3.Cross(Microsoft.DirectX.Vector3.Subtract(v2, v1), Microsoft.DirectX.Vector3.Subtract(v1, v0))
+            faceNormal = Microsoft.DirectX.Vector3.Cross(Microsoft.DirectX.Vector3.Subtract(v2, v1), Microsoft.DirectX.Vector3.Subtract(v1, v0))
 
-            dot = Microsoft.DirectX.Vector3.Dot(lightDirection, light)
+            dot = Microsoft.DirectX.Vector3.Dot(faceNormal, light)
             ' Only faces whose normal has a non-negative dot product with the light contribute
             ' edges. An edge shared by two such faces is added twice and removed by AddEdge, which
             ' leaves only the outline edges.

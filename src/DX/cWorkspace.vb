@@ -387,31 +387,31 @@ Public Class cGraphicsPositionColoredLineCollection
                                        ByRef xj As Double, ByRef yj As Double, _
                                        ByRef Distance As Double, ByRef RD As Double, _
                                        ByRef db As Double, Optional ByVal LimitForInSegment As Boolean = True) As Boolean
-        Dim temp1 As Double, temp2 As Double, r As Double
+        Dim minX As Double, maxBound As Double, minY As Double
         Dim dx As Double, dY As Double, L As Double
         Dim dxr As Double, dyr As Double, Lr As Double
         FindLineSnapClick = False
         Distance = 0
         RD = 0
         If XI < xj Then
-            temp1 = XI - db
-            temp2 = xj + db
+            minX = XI - db
+            maxBound = xj + db
         Else
-            temp1 = xj - db
-            temp2 = XI + db
+            minX = xj - db
+            maxBound = XI + db
         End If
         If LimitForInSegment Then
-            If (xp < temp1) Or (xp > temp2) Then Exit Function
+            If (xp < minX) Or (xp > maxBound) Then Exit Function
         End If
         If YI < yj Then
-            r = YI - db
-            temp2 = yj + db
+            minY = YI - db
+            maxBound = yj + db
         Else
-            r = yj - db
-            temp2 = YI + db
+            minY = yj - db
+            maxBound = YI + db
         End If
         If LimitForInSegment Then
-            If (yp < r) Or (yp > temp2) Then Exit Function
+            If (yp < minY) Or (yp > maxBound) Then Exit Function
         End If
         dx = xj - XI
         dY = yj - YI
@@ -513,14 +513,14 @@ Public Class cGraphicsPositionColoredVertexCollection
                 Microsoft.DirectX.Direct3D.CustomVertex.PositionColored), _
                 m_PositionColoredVertex.Count + 1, m_D3DDev, Microsoft.DirectX.Direct3D.Usage.None, _
                 Microsoft.DirectX.Direct3D.CustomVertex.PositionColored.Format, Microsoft.DirectX.Direct3D.Pool.Managed)
-        Dim selBuff As Microsoft.DirectX.Direct3D.CustomVertex.PositionColored() _
+        Dim data As Microsoft.DirectX.Direct3D.CustomVertex.PositionColored() _
             = CType(m_vbLines.Lock(0, Microsoft.DirectX.Direct3D.LockFlags.None), _
             Microsoft.DirectX.Direct3D.CustomVertex.PositionColored())
         ' SortedDictionary enumerates in ascending key order, and a line's two vertices have
         ' consecutive keys and are removed together, so each line's ends stay adjacent in the
         ' buffer.
         For i = 1 To m_PositionColoredVertex.Count
-            selBuff(i) = m_PositionColoredVertex.ElementAt(i - 1).Value
+            data(i) = m_PositionColoredVertex.ElementAt(i - 1).Value
         Next
 
         m_vbLines.Unlock()
