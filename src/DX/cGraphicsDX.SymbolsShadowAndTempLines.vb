@@ -394,7 +394,7 @@ Namespace DX
                         Angle = CalCulateAngle2(X2L - X1L, Y2L - Y1L)
                         ' When the upward angle lies above π/2 and at most 3π/2, the text angle is
                         ' turned by half a turn so the caption does not read backwards. An angle
-                        ' of exactly π is left unchanged by both branches.
+                        ' of exactly π is turned too, as 3.14159265358979 lies just below π.
                         If Angle2 > 3.14159265358979 And Angle2 <= (3.14159265358979 / 2 * 3) Then
                             Angle = Angle + 3.14159265358979
                         Else
