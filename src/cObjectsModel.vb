@@ -1,12 +1,8 @@
 Imports System.Collections.Generic
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.MathUtil
 Imports ZENLELIX.NAUtil.Common
-Imports ZENLELIX.NAUtil.Gr3D.GR3DUtilities
 Imports ZENLELIX.NAUtil.Gr3D
-Imports SharpDX.DXGI.Device
 Imports ZENLELIX.ExtendedTemplates.DX
-Imports System.ComponentModel.Design.ObjectSelectorEditor
 Imports Microsoft.Win32.SafeHandles
 Imports System.ComponentModel
 

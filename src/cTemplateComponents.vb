@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.ZENLELIXCommon.Geometry
 Imports ZENLELIX.NAUtil.Common
 Imports ZENLELIX.NAUtil.Gr3D
 Imports ZENLELIX.ExtendedTemplates.DX

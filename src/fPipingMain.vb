@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports System
 Imports SharpDX.Direct3D
-Imports SharpDX.Direct3D11
 Imports SharpDX
 Imports System.Drawing
 Imports System.Windows.Forms
@@ -16,7 +15,6 @@ Imports mdx = Microsoft.DirectX
 Imports dx9 = Microsoft.DirectX.Direct3D
 Imports ZENLELIX.ZENLELIXCommon.DX11.System
 Imports ZENLELIX.ZENLELIXCommon.DX11.Graphics
-Imports dx11 = SharpDX.Direct3D11
 ''' <summary>
 ''' Dialog that builds a list of template components, previews them and exports them to SAP2000 on
 ''' OK. Every entry in lstMain.Items must sit at the same index as its entry in m_Model.Components,

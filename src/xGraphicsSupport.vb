@@ -5,7 +5,6 @@ Imports ZENLELIX.NAUtil
 Imports ZENLELIX.NAUtil.Gr3D
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
-Imports SharpDX.Direct3D11
 Imports System.Drawing
 
 Public Class xGraphicsSupport

@@ -1,13 +1,8 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.InteropServices
-Imports ZENLELIX.NAUtil.Au
-Imports ZENLELIX.NAUtil.AuExt
-Imports ZENLELIX.NAUtil.Copy
 Imports ZENLELIX.NAUtil.Gr3D
-Imports ZENLELIX.NAUtil.VS
 Imports SharpDX
-Imports ZENLELIX.NAUtil.Interop
 
 Public Class xSap2000Handler
 
