@@ -876,7 +876,6 @@ Public Class fPipingMain
         For T As Integer = 0 To NumTriangles - 1
             If TypeOf Items.Item(T) Is cGMTriangle Then
                 Dim ThisTri As cGMTriangle = DirectCast(Items.Item(T), cGMTriangle)
-                Dim myArgb As Integer
                 Dim myColor As System.Drawing.Color
                 Dim transFactor As Integer = 255
                 myColor = System.Drawing.Color.Red
@@ -1136,7 +1135,6 @@ Public Class fPipingMain
         For T As Integer = 1 To NumLines
             If TypeOf Items.Item(T) Is cGMLine Then
                 Dim ThisTri As cGMLine = DirectCast(Items.Item(T), cGMLine)
-                Dim myArgb As Integer
                 Dim myColor As System.Drawing.Color
                 Dim transFactor As Integer = 255
                 ' transFactor is passed ByRef and may be lowered by ConvertIntegerToColor. It must

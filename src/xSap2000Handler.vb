@@ -17,21 +17,9 @@ Public Class xSap2000Handler
         Dim SapModel As SAP2000v18.cSapModel = Nothing
         Dim bUserSupplied() As Boolean = Nothing
         Dim ret As Long
-        Dim pnt1 As Integer
-        Dim pnt2 As Integer
-        Dim pnt3 As Integer
-        Dim pnt4 As Integer
-        Dim iNumPnts As Integer
-        Dim errs As Integer
-        Dim warnings As Integer
-        Dim dVersion As Double
         Dim SAPObject As SAP2000v18.cOAPI = Nothing
         Dim tLfact As Double
-        Dim iObjectCount As Integer
         Dim CoincTol_Mod As Double
-        Dim CoincTol As Double
-        Dim mergFlag As Boolean
-        Dim NewPts As Boolean
 
         If File.Exists(sSAPExe) Then
             asm = System.Reflection.Assembly.LoadFrom(sSAPExe)
@@ -118,21 +106,10 @@ Public Class xSap2000Handler
         Dim SapModel As SAP2000v18.cSapModel
         Dim bUserSupplied() As Boolean = Nothing
         Dim ret As Long
-        Dim pnt1 As Integer
-        Dim pnt2 As Integer
-        Dim pnt3 As Integer
-        Dim pnt4 As Integer
-        Dim iNumPnts As Integer
-        Dim errs As Integer
-        Dim warnings As Integer
-        Dim dVersion As Double
         Dim SAPObject As SAP2000v18.cOAPI = Nothing
         Dim tLfact As Double
-        Dim iObjectCount As Integer
         Dim CoincTol_Mod As Double
         Dim CoincTol As Double
-        Dim mergFlag As Boolean
-        Dim NewPts As Boolean
 
         Try
             SAPObject = Marshal.GetActiveObject("ZENLELIX.SAP2000.API.SapObject")
@@ -216,9 +193,6 @@ Public Class xSap2000Handler
     Private Shared Function FindMergeTolFromCurrentModel(ByVal CurrentTol As Double, ByVal inModel As cSapModel, ByVal tLfact As Double) As Double
 
         Dim nxtDist As Double
-        Dim x1, y1, z1, x2, y2, z2 As Double
-        Dim md_num As Integer
-        Dim mergFlag As Boolean
         Dim nxtTol As Double
 
         nxtTol = CurrentTol
@@ -254,9 +228,6 @@ Public Class xSap2000Handler
     Private Shared Function FindMergeTolFromCurrentModel(ByVal CurrentTol As Double, ByVal inModel As cModelForSAP, ByVal tLfact As Double) As Double
 
         Dim nxtDist As Double
-        Dim x1, y1, z1, x2, y2, z2 As Double
-        Dim md_num As Integer
-        Dim mergFlag As Boolean
         Dim nxtTol As Double
 
         nxtTol = CurrentTol
@@ -303,8 +274,6 @@ Public Class xSap2000Handler
     Private Shared Sub AddAreaObjects(ByVal inModel As cSapModel, ByVal inSapModel As SAP2000v18.cSapModel, ByVal inLfact As Double)
 
         Dim iNumPnts As Integer
-        Dim errs As Integer
-        Dim warnings As Integer
 
         For Each mySapArea As cSapArea In inModel.Areas
             Dim PntsX(4) As Double
