@@ -137,9 +137,8 @@ Public Class cTemplateModel
     ''' </summary>
     Public Sub UpdateComponentMesh()
         For i = 0 To Components.Count - 1
-            Dim aObj = CType(Components.Item(i), cModelNamed)
-            If aObj.Alive = True Then
-                CType(Components.Item(i), cTemplateComponent).UpdateGeometricMesh()
+            If Components.Item(i).Alive = True Then
+                Components.Item(i).UpdateGeometricMesh()
             End If
         Next
     End Sub
@@ -147,10 +146,9 @@ Public Class cTemplateModel
     Public Function ComputeBounds() As sBounds3D
         Dim rBounds = New sBounds3D(0)
         For i = 0 To Components.Count - 1
-            Dim aObj = CType(Components.Item(i), cModelNamed)
-            If aObj.Alive = True Then
+            If Components.Item(i).Alive = True Then
                 ' Each live component widens the shared bounds in place.
-                CType(Components.Item(i), cTemplateComponent).UpdateBounds(rBounds)
+                Components.Item(i).UpdateBounds(rBounds)
             End If
         Next
 
@@ -168,9 +166,8 @@ Public Class cTemplateModel
         AddAxisToView(inDx, inDispSetting)
 
         For idx = 0 To Components.Count - 1
-            Dim aObj = CType(Components.Item(idx), cModelNamed)
-            If aObj.Alive = True Then
-                CType(Components.Item(idx), cTemplateComponent).UpdateDisplay(inDx, inDispSetting)
+            If Components.Item(idx).Alive = True Then
+                Components.Item(idx).UpdateDisplay(inDx, inDispSetting)
             End If
         Next
 
@@ -179,7 +176,7 @@ Public Class cTemplateModel
     Public Function GetModelTriangles(ByVal inDispSetting As cDisplaySettingsPiping) As cGMEntities
         Dim rEntities As New cGMEntities
         For idx = 0 To Components.Count - 1
-            If CType(Components.Item(idx), cModelNamed).Alive = True Then
+            If Components.Item(idx).Alive = True Then
                 Dim workEntities = Components.Item(idx).GetModelTriangles(inDispSetting)
                 If Not workEntities Is Nothing Then
                     For j = 0 To workEntities.Count
@@ -196,7 +193,7 @@ Public Class cTemplateModel
     Public Function GetModelLines(ByVal inDispSetting As cDisplaySettingsPiping) As cGMEntities
         Dim rEntities As New cGMEntities
         For idx = 0 To Components.Count - 1
-            If CType(Components.Item(idx), cModelNamed).Alive = True Then
+            If Components.Item(idx).Alive = True Then
                 Dim workEntities = Components.Item(idx).GetModelLines(inDispSetting)
                 If Not workEntities Is Nothing Then
                     For j = 0 To workEntities.Count
@@ -281,8 +278,8 @@ Public Class cTemplateModel
     Public Function GetFinalMesh() As cGMEntities
         Dim rEntities As New cGMEntities
         For i = 0 To Components.Count - 1
-            If CType(Components.Item(i), cModelNamed).Alive = True Then
-                Dim aEntities = CType(Components.Item(i), cTemplateComponent).GetGeometricMesh
+            If Components.Item(i).Alive = True Then
+                Dim aEntities = Components.Item(i).GetGeometricMesh
                 rEntities.Add(aEntities)
             End If
         Next
@@ -297,7 +294,7 @@ Public Class cTemplateModel
         For a = 0 To Components.Count - 1
 
             Dim aMeshes = Components.Item(a).GetGeometricMesh
-            If Not aMeshes Is Nothing And CType(Components.Item(a), cModelNamed).Alive = True Then
+            If Not aMeshes Is Nothing And Components.Item(a).Alive = True Then
 
                 Dim aPolygons = aMeshes.GetEntities(eGeomEntityTypes.CP_Polygon3D)
 
@@ -360,11 +357,11 @@ Public Class cTemplateModel
         Dim aTol = aConTol * approxLFactor
 
         For i As Integer = 0 To Components.Count - 1
-            If CType(Components.Item(i), cModelNamed).Alive = True Then
+            If Components.Item(i).Alive = True Then
                 ' Starting at i + 1 visits each unordered pair once, so a joint is not constrained
                 ' twice from both sides.
                 For j As Integer = i + 1 To Components.Count - 1
-                    If CType(Components.Item(j), cModelNamed).Alive = True And (j <> i) Then
+                    If Components.Item(j).Alive = True And (j <> i) Then
                         Dim c1 = Components.Item(i)
                         Dim c2 = Components.Item(j)
 
