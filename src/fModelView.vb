@@ -46,7 +46,7 @@ Public Class fModelView
     ''' before initializing it. So sys normally exists here, and the Else branch just enables it and
     ''' draws.
     ''' </summary>
-    Private Sub fMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fModelView_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         InitializeApplication()
 
@@ -74,7 +74,7 @@ Public Class fModelView
     ''' <summary>
     ''' Exceptions during shutdown are swallowed so the form always closes.
     ''' </summary>
-    Private Sub fMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub fModelView_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If UseDirectX11Code = False Then
             If Me.dx Is Nothing = False Then
 
@@ -255,7 +255,7 @@ Public Class fModelView
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub Picturebox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
+    Private Sub picMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
 
         If UseDirectX11Code Then
             If sys Is Nothing = False Then

@@ -74,7 +74,7 @@ Public Class fPipingMain
     ''' <summary>
     ''' Exceptions are ignored because Activated can fire before sys exists.
     ''' </summary>
-    Private Sub fMain_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub fPipingMain_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         If UseDirectX11Code = False Then
             If Not dx Is Nothing Then dx.oneFrameRender()
         Else
@@ -97,7 +97,7 @@ Public Class fPipingMain
             End Try
         End If
     End Sub
-    Private Sub fMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fPipingMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Set Help
         SetHelp(Me, Me.HelpProvider1, 730)
         ' m_Model and myDispSet must exist before UpdateModelAndView below builds the preview.
@@ -222,7 +222,7 @@ Public Class fPipingMain
             End If
         End If
     End Sub
-    Private Sub Pic_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseDown
+    Private Sub picMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseDown
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseDown(sender, e)
@@ -246,7 +246,7 @@ Public Class fPipingMain
             End Select
         End If
     End Sub
-    Private Sub Picturebox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
+    Private Sub picMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseMove(sender, e)
@@ -260,7 +260,7 @@ Public Class fPipingMain
             End If
         End If
     End Sub
-    Private Sub Pic_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseUp
+    Private Sub picMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseUp
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseUp(sender, e)
