@@ -98,7 +98,7 @@ Public Class fModelView
     End Sub
 
     Private Sub InitializeApplication()
-        xApp.InitializeApplication(New cUnits() With {.Length = CType(1, cUnits.eLength), .Force = CType(2, cUnits.eForce), .Temperature = CType(2, cUnits.eTemperature)})
+        xApp.InitializeApplication(New cUnits() With {.Length = cUnits.eLength.inch, .Force = cUnits.eForce.kip, .Temperature = cUnits.eTemperature.C})
 
         ' Bridge must be assigned before the form loads. ComputeBounds is called on m_Model during
         ' view creation.

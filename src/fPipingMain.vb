@@ -208,7 +208,7 @@ Public Class fPipingMain
                     End If
                     ' The ortho zoom is used for OrthoCode 3 or 4, or for an aperture of 0, which
                     ' UpdateModelAndView sets for orthographic projection.
-                    If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+                    If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                         dx.PerformZoomWheelInOrthoMode(myZoomFactor, e.X, e.Y)
                     Else
                         dx.PerformZoomWheelIn3D(myZoomFactor, e.X, e.Y)
@@ -586,7 +586,7 @@ Public Class fPipingMain
         '
         Dim myZoomFactor As Double = 0.9
         If Not dx Is Nothing Then
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                 dx.PerformZoomWheelInOrthoMode(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
             Else
                 dx.PerformZoomWheelIn3D(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
@@ -610,7 +610,7 @@ Public Class fPipingMain
         '
         Dim myZoomFactor As Double = 1.1
         If Not dx Is Nothing Then
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                 dx.PerformZoomWheelInOrthoMode(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
             Else
                 dx.PerformZoomWheelIn3D(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
