@@ -284,14 +284,14 @@ Public Class cBridgeComponent
         Dim aFillC As Color
         Dim aLineC As Color
 
-        Dim aObj As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
+        Dim aDispOpt As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
         Dim aPtsC As Boolean = inDispSetting.UsePointColors
         Dim aUseDevCordsOfPts As Boolean = inDispSetting.UseDevelopedCords
         Dim aFillC32 As Int32
         Dim aLineC32 As Int32
 
-        aFillC = aObj.FillColor
-        aLineC = aObj.LineColor
+        aFillC = aDispOpt.FillColor
+        aLineC = aDispOpt.LineColor
 
         aFillC32 = aFillC.ToArgb()
         aLineC32 = aLineC.ToArgb()
@@ -337,14 +337,14 @@ Public Class cBridgeComponent
         Dim aFillC As Color
         Dim aLineC As Color
 
-        Dim aObj As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
+        Dim aDispOpt As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
         Dim aPtsC As Boolean = inDispSetting.UsePointColors
         Dim aUseDevCordsOfPts As Boolean = inDispSetting.UseDevelopedCords
         Dim aFillC32 As Int32
         Dim aLineC32 As Int32
 
-        aFillC = aObj.FillColor
-        aLineC = aObj.LineColor
+        aFillC = aDispOpt.FillColor
+        aLineC = aDispOpt.LineColor
 
         aFillC32 = aFillC.ToArgb()
         aLineC32 = aLineC.ToArgb()
@@ -360,11 +360,11 @@ Public Class cBridgeComponent
         Select Case inDispSetting.ModelViewType
             Case NAUtil.Gr3D.eModelViewTypes.Solid
 
-                For Each aPt As NAUtil.Gr3D.cGMTriangle In aTriMesh.Items
-                    If aPt Is Nothing = False Then
+                For Each aTri As NAUtil.Gr3D.cGMTriangle In aTriMesh.Items
+                    If aTri Is Nothing = False Then
                         ' Stored as an OLE colour (red in the low byte), the form the view's
                         ' ConvertIntegerToColor decodes. For example, opaque blue is 16711680.
-                        aPt.Color = ColorTranslator.ToOle(aFillC)
+                        aTri.Color = ColorTranslator.ToOle(aFillC)
                     End If
                 Next
 
@@ -389,14 +389,14 @@ Public Class cBridgeComponent
         Dim aFillC As Color
         Dim aLineC As Color
 
-        Dim aObj As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
+        Dim aDispOpt As NAUtil.Gr3D.cObjDisplayOpt = inDispSetting.GetObjectDisplayProps(Color.Blue, Color.Blue)
         Dim aPtsC As Boolean = inDispSetting.UsePointColors
         Dim aUseDevCordsOfPts As Boolean = inDispSetting.UseDevelopedCords
         Dim aFillC32 As Int32
         Dim aLineC32 As Int32
 
-        aFillC = aObj.FillColor
-        aLineC = aObj.LineColor
+        aFillC = aDispOpt.FillColor
+        aLineC = aDispOpt.LineColor
 
         aFillC32 = aFillC.ToArgb()
         aLineC32 = aLineC.ToArgb()
@@ -410,10 +410,10 @@ Public Class cBridgeComponent
         Select Case inDispSetting.ModelViewType
             Case NAUtil.Gr3D.eModelViewTypes.Solid
 
-                For Each aPt As NAUtil.Gr3D.cGMLine In aLineMesh.Items
-                    If aPt Is Nothing = False Then
+                For Each aLine As NAUtil.Gr3D.cGMLine In aLineMesh.Items
+                    If aLine Is Nothing = False Then
                         ' Stored as an OLE colour, as in GetTriangles.
-                        aPt.Color = ColorTranslator.ToOle(aLineC)
+                        aLine.Color = ColorTranslator.ToOle(aLineC)
                     End If
                 Next
 

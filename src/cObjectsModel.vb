@@ -179,18 +179,18 @@ Public Class cObjectsModel
                     Case eMouseToolTypes.Pointer
 
                     Case eMouseToolTypes.SelectPointer
-                        Dim ModelNames(0) As Integer ' Model names that have been hit
+                        Dim ModelNumbers(0) As Integer ' Model numbers that have been hit
                         Dim Distances(0) As Double ' Distances from the point hit every object chosen
-                        Dim SortedModelNumbs() As String
+                        Dim SortedModelNames() As String
                         ' Hit results are read from index 1. Each hit number is one-based, so 1 is
                         ' subtracted to index Models.
-                        If inDx.GraphicsObjects.PerformHitTest(e.X, e.Y, ModelNames, Distances) = True Then
+                        If inDx.GraphicsObjects.PerformHitTest(e.X, e.Y, ModelNumbers, Distances) = True Then
                             Dim CurrentModelName As String = Me.Name
-                            If Not ModelNames Is Nothing Then
-                                Dim myUbound As Integer = ModelNames.GetUpperBound(0)
-                                ReDim SortedModelNumbs(myUbound)
+                            If Not ModelNumbers Is Nothing Then
+                                Dim myUbound As Integer = ModelNumbers.GetUpperBound(0)
+                                ReDim SortedModelNames(myUbound)
                                 For i As Integer = 1 To myUbound
-                                    SortedModelNumbs(i) = inDx.GraphicsObjects.Models(ModelNames(i) - 1).Name
+                                    SortedModelNames(i) = inDx.GraphicsObjects.Models(ModelNumbers(i) - 1).Name
                                 Next
 
                             End If

@@ -721,14 +721,14 @@ Public Class fPipingMain
     ''' one is left as is. On failed initialization the preview is hidden, but sys stays assigned.
     ''' </summary>
     Private Sub StartRenderedView(Optional ByVal inRenewDx As Boolean = False)
-        Dim asyncSharders() As String = New String(0) {}
+        Dim errors() As String = New String(0) {}
         If sys Is Nothing OrElse inRenewDx = True Then
             If Not sys Is Nothing Then sys.Shutdown()
             sys = New ZENLELIX.ZENLELIXCommon.DX11.System.System
             Try
                 If InitializeSystem(sys) Then
                     sys.Enabled = True
-                    sys.Run(picMain, asyncSharders)
+                    sys.Run(picMain, errors)
                     sys.RenderFrame()
                     sys.CurrentMouseMode = "DynamicRotation"
                     sys.FixedMouseMode = True
@@ -745,7 +745,7 @@ Public Class fPipingMain
     ''' False so the caller can hide the preview.
     ''' </summary>
     Private Function InitializeSystem(ByRef ts As ZENLELIX.ZENLELIXCommon.DX11.System.System) As Boolean
-        Dim asyncSharders() As String = New String(0) {}
+        Dim errors() As String = New String(0) {}
         m_Model.DisplaySettings = myDispSet
         m_Model.UpdateComponentMesh()
         Dim tempbounds As sBounds3D = m_Model.ComputeBounds
@@ -771,8 +771,8 @@ Public Class fPipingMain
         If ts.InitializeConfiguration("Dx view", picMain.Width, picMain.Height) = False Then Return False
         ts.InitializeWindows(picMain)
         If Not ts.InitializeInput() Then Return False
-        asyncSharders = New String(0) {}
-        If Not ts.InitializeGraphics(picMain, asyncSharders) Then Return False
+        errors = New String(0) {}
+        If Not ts.InitializeGraphics(picMain, errors) Then Return False
         ' Direct3D Graphic Class
         Try
             Dim gd As ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics = ts.Graphics
@@ -783,7 +783,7 @@ Public Class fPipingMain
             ts.SetScreenNear(CSng(Tdist * 0.01))
             ts.SetScreendepth(CSng(Tdist * 10))
             ts.SetZoomFactor(CSng(Tdist * 0.01))
-            gd.InitializeD3D(ts.Configuration, picMain.Handle, asyncSharders)
+            gd.InitializeD3D(ts.Configuration, picMain.Handle, errors)
             gd.InitializeCamera(Me.EyePosition.X, Me.EyePosition.Y, Me.EyePosition.Z, Me.FocusPosition.X, Me.FocusPosition.Y, Me.FocusPosition.Z)
             Dim mNewModelElements As Lines.ModelFormat() = Me.InitializeConnectionLines()
             ' Empty vertex arrays are skipped. The floor is always created because it never has
@@ -1134,27 +1134,27 @@ Public Class fPipingMain
         Dim II As Integer = -1
         For T As Integer = 1 To NumLines
             If TypeOf Items.Item(T) Is cGMLine Then
-                Dim ThisTri As cGMLine = DirectCast(Items.Item(T), cGMLine)
+                Dim ThisLine As cGMLine = DirectCast(Items.Item(T), cGMLine)
                 Dim myColor As System.Drawing.Color
                 Dim transFactor As Integer = 255
                 ' transFactor is passed ByRef and may be lowered by ConvertIntegerToColor. It must
                 ' be read after this call for the alpha of this line.
-                myColor = ConvertIntegerToColor(ThisTri.Color, transFactor)
+                myColor = ConvertIntegerToColor(ThisLine.Color, transFactor)
                 Dim Tempcolor4 As New SharpDX.Color4(CSng(myColor.R / 256), CSng(myColor.G / 256), CSng(myColor.B / 256), CSng(transFactor / 255))
                 ' Vertex: A
                 II = II + 1
                 With myModel(II)
-                    .x = CSng(ThisTri.Pt1.X)
-                    .y = CSng(ThisTri.Pt1.Y)
-                    .z = CSng(ThisTri.Pt1.Z)
+                    .x = CSng(ThisLine.Pt1.X)
+                    .y = CSng(ThisLine.Pt1.Y)
+                    .z = CSng(ThisLine.Pt1.Z)
                     .clr = Tempcolor4
                 End With
                 ' Vertex: B
                 II = II + 1
                 With myModel(II)
-                    .x = CSng(ThisTri.Pt2.X)
-                    .y = CSng(ThisTri.Pt2.Y)
-                    .z = CSng(ThisTri.Pt2.Z)
+                    .x = CSng(ThisLine.Pt2.X)
+                    .y = CSng(ThisLine.Pt2.Y)
+                    .z = CSng(ThisLine.Pt2.Z)
                     .clr = Tempcolor4
                 End With
 

@@ -252,10 +252,10 @@ Friend Module mTemplatesMain
     ''' <summary>
     ''' Writes slots K1 and K1 + 1 with coordinates divided by CordFactor, then moves K1 on by 2.
     ''' </summary>
-    Sub AddLineToArrays(ByVal tTri As cGMLine, ByVal inColor As Integer, ByRef K1 As Integer, ByRef tClr() As Integer, ByRef tX() As Single, ByRef ty() As Single, ByRef tz() As Single)
+    Sub AddLineToArrays(ByVal tLine As cGMLine, ByVal inColor As Integer, ByRef K1 As Integer, ByRef tClr() As Integer, ByRef tX() As Single, ByRef ty() As Single, ByRef tz() As Single)
         Dim px As Double = 1 / CordFactor
-        tX(K1) = tTri.Pt1.X * px : ty(K1) = tTri.Pt1.Y * px : tz(K1) = tTri.Pt1.Z * px
-        tX(K1 + 1) = tTri.Pt2.X * px : ty(K1 + 1) = tTri.Pt2.Y * px : tz(K1 + 1) = tTri.Pt2.Z * px
+        tX(K1) = tLine.Pt1.X * px : ty(K1) = tLine.Pt1.Y * px : tz(K1) = tLine.Pt1.Z * px
+        tX(K1 + 1) = tLine.Pt2.X * px : ty(K1 + 1) = tLine.Pt2.Y * px : tz(K1 + 1) = tLine.Pt2.Z * px
         tClr(K1) = inColor : tClr(K1 + 1) = inColor
         K1 += 2
     End Sub

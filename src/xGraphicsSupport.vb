@@ -93,15 +93,15 @@ Public Class xGraphicsSupport
         ' every array, so keeping one more triangle here would write past the end.
         For N As Integer = 1 To tC
           tTri = CType(tTris.Item(N), cGMTriangle)
-          Dim SkipPt As Boolean = False
+          Dim KeepTri As Boolean = False
           If tTri.ParentType <> "" Then
             ' True here means the triangle is written. Triangles with an empty ParentType are
             ' always kept in this overload.
-            If tTri.ParentType.IndexOf(inParentID) >= 0 Then SkipPt = True
+            If tTri.ParentType.IndexOf(inParentID) >= 0 Then KeepTri = True
           Else
-            SkipPt = True
+            KeepTri = True
           End If
-          If SkipPt Then
+          If KeepTri Then
             ttFC += 1
             ttvC += 1
             tX(ttvC) = CSng(tTri.Pt1.X * tFactor)
@@ -169,11 +169,11 @@ Public Class xGraphicsSupport
     Dim tX(tVC) As Single, ty(tVC) As Single, tZ(tVC) As Single
     Dim TNX(tVC) As Single, Tny(tVC) As Single, Tnz(tVC) As Single
     Dim tClr(tVC) As Integer
-    Dim m As cGMTriangle
+    Dim tTri As cGMTriangle
 
     For N As Integer = 1 To tTris.Count
-      m = CType(tTris.Item(N), cGMTriangle)
-      AddTrinagleToArrays(m, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
+      tTri = CType(tTris.Item(N), cGMTriangle)
+      AddTrinagleToArrays(tTri, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
     Next
 
     AddTrianglesToDXModel(inMod, inUseMetalic, K1 - 1, tClr, tX, ty, tZ, TNX, Tny, Tnz)
@@ -192,14 +192,14 @@ Public Class xGraphicsSupport
     Dim tX(tVC) As Single, ty(tVC) As Single, tZ(tVC) As Single
     Dim TNX(tVC) As Single, Tny(tVC) As Single, Tnz(tVC) As Single
     Dim tClr(tVC) As Integer
-    Dim m As cGMTriangle
+    Dim tTri As cGMTriangle
 
     For N As Integer = 1 To tTris.Count
-      m = CType(tTris.Item(N), cGMTriangle)
+      tTri = CType(tTris.Item(N), cGMTriangle)
       ' Unlike the mesh overload, triangles with an empty ParentType are left out here.
-      If m.ParentType <> "" Then
-        If m.ParentType.IndexOf(inParentID) >= 0 Then
-          AddTrinagleToArrays(m, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
+      If tTri.ParentType <> "" Then
+        If tTri.ParentType.IndexOf(inParentID) >= 0 Then
+          AddTrinagleToArrays(tTri, inClr, K1, tClr, tX, ty, tZ, TNX, Tny, Tnz, inUsePointColor)
         End If
       End If
     Next
@@ -380,7 +380,7 @@ Public Class xGraphicsSupport
   ''' Writes one line into slots K1 and K1+1, divided by CordFactor, and advances K1 by 2. Both ends
   ''' get inColor.
   ''' </summary>
-  Public Shared Sub AddLineToArrays(ByVal tTri As NAUtil.Gr3D.cGMLine, _
+  Public Shared Sub AddLineToArrays(ByVal tLine As NAUtil.Gr3D.cGMLine, _
                                          ByVal inColor As Integer, _
                                         ByRef K1 As Integer, _
                               ByRef tClr() As Integer, _
@@ -389,12 +389,12 @@ Public Class xGraphicsSupport
                               ByRef tz() As Single)
     '============================================
     Dim tFactor As Double = 1 / xApp.CordFactor
-    tX(K1) = CSng(tTri.Pt1.X * tFactor)
-    ty(K1) = CSng(tTri.Pt1.Y * tFactor)
-    tz(K1) = CSng(tTri.Pt1.Z * tFactor)
-    tX(K1 + 1) = CSng(tTri.Pt2.X * tFactor)
-    ty(K1 + 1) = CSng(tTri.Pt2.Y * tFactor)
-    tz(K1 + 1) = CSng(tTri.Pt2.Z * tFactor)
+    tX(K1) = CSng(tLine.Pt1.X * tFactor)
+    ty(K1) = CSng(tLine.Pt1.Y * tFactor)
+    tz(K1) = CSng(tLine.Pt1.Z * tFactor)
+    tX(K1 + 1) = CSng(tLine.Pt2.X * tFactor)
+    ty(K1 + 1) = CSng(tLine.Pt2.Y * tFactor)
+    tz(K1 + 1) = CSng(tLine.Pt2.Z * tFactor)
     tClr(K1) = inColor
     tClr(K1 + 1) = inColor
     K1 = K1 + 2
