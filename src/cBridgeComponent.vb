@@ -260,8 +260,7 @@ Public Class cBridgeComponent
 
     Protected Function GetSAPLineSection(inName As String, inBx As Double, inBy As Double) As cSAPFrameSection
         ' inBy is passed before inBx; keep this order when changing callers.
-        Dim aSect As New cSAPFrameSection(inName, inBy, inBx)
-        Return aSect
+        Return New cSAPFrameSection(inName, inBy, inBx)
     End Function
 
     <System.ComponentModel.Browsable(False)>

@@ -113,9 +113,9 @@ Public Class cObjectsModel
         myGeometry = X1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
         Dim myGeometryY As cGMEntities = Y1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
         Dim myGeometryZ As cGMEntities = Z1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
-        myGeometry.AssignColor((Color.Red.ToArgb))
-        myGeometryY.AssignColor((Color.Green.ToArgb))
-        myGeometryZ.AssignColor((Color.Blue.ToArgb))
+        myGeometry.AssignColor(Color.Red.ToArgb)
+        myGeometryY.AssignColor(Color.Green.ToArgb)
+        myGeometryZ.AssignColor(Color.Blue.ToArgb)
 
 
         ' Both branches merge the triangles of all three arrows into one list. Only the routine
@@ -126,7 +126,7 @@ Public Class cObjectsModel
             myTris1.Add(myGeometryY.GetEntities(eGeomEntityTypes.eTriangles))
             myTris1.Add(myGeometryZ.GetEntities(eGeomEntityTypes.eTriangles))
 
-            AddTrianglesToDXModelMesh(myLineModel, myTris1, (System.Drawing.Color.Gray).ToArgb, True, False)
+            AddTrianglesToDXModelMesh(myLineModel, myTris1, System.Drawing.Color.Gray.ToArgb, True, False)
 
         Else       'if use directx mesh...
 
@@ -135,7 +135,7 @@ Public Class cObjectsModel
             myTris.Add(myGeometryY.GetEntities(eGeomEntityTypes.eTriangles))
             myTris.Add(myGeometryZ.GetEntities(eGeomEntityTypes.eTriangles))
 
-            AddTrianglesToDXModel(myLineModel, myTris, CInt(System.Drawing.Color.Gray.ToArgb), True, False)
+            AddTrianglesToDXModel(myLineModel, myTris, System.Drawing.Color.Gray.ToArgb, True, False)
 
         End If
 
@@ -521,7 +521,6 @@ Public Class cModelForSAP
 
     Public Overrides Function UpdateDisplay(ByVal inDx As cGraphicsDX, ByVal inDispSetting As cDisplaySettings) As Boolean
 
-        Dim myName As String = Me.Name
 
         ' The whole scene is rebuilt on each call: frames, then shells, then cables, all under the
         ' model name "SAPModel". Frames, shells and cables must exist, so Initialize has to have
