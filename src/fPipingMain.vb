@@ -128,11 +128,11 @@ Public Class fPipingMain
         Dim HelpPath As String = ""
         Dim SapHelpFileName As String = "SAP2000.chm"
         UseCHMHelpOnly = True
-        Dim msg As String
+        Dim helpKeyword As String
         Try
             ' The topic number is passed as text because SetHelpKeyword takes a string. The
             ' TopicId navigator then treats it as a numeric topic id.
-            msg = HelpTopic
+            helpKeyword = HelpTopic
             If HelpPath = "" Then
                 ' Help is in same folder as the main executable (in this library)
                 MyHelpProvider.HelpNamespace = My.Application.Info.DirectoryPath & "\" & SapHelpFileName
@@ -140,7 +140,7 @@ Public Class fPipingMain
                 ' Run from source code: help is pointed to SAP2000 application
                 MyHelpProvider.HelpNamespace = HelpPath & SapHelpFileName
             End If
-            MyHelpProvider.SetHelpKeyword(MyForm, msg)
+            MyHelpProvider.SetHelpKeyword(MyForm, helpKeyword)
             MyHelpProvider.SetHelpNavigator(MyForm, HelpNavigator.TopicId)
         Catch ex As Exception
         End Try

@@ -200,7 +200,6 @@ Public Class xSap2000Handler
             Dim PntsX(4) As Double
             Dim PntsY(4) As Double
             Dim PntsZ(4) As Double
-            Dim pointName0 As String = String.Empty
 
             '  Get the coordinates of the current object
             For pnt1 = 1 To myArea.Points.Length - 1
@@ -235,7 +234,6 @@ Public Class xSap2000Handler
             Dim PntsX() As Double = Nothing
             Dim PntsY() As Double = Nothing
             Dim PntsZ() As Double = Nothing
-            Dim pointName0 As String = String.Empty
 
             Dim myArea As cSAPShell = inModel.Shells(i)
             ReDim PntsX(0)
@@ -279,7 +277,7 @@ Public Class xSap2000Handler
             Dim PntsX(4) As Double
             Dim PntsY(4) As Double
             Dim PntsZ(4) As Double
-            Dim pointName0 As String = String.Empty
+            Dim areaName As String = String.Empty
 
             '  Get the coordinates of the current object
             For pnt1 = 1 To mySapArea.Points.Length - 1
@@ -291,9 +289,9 @@ Public Class xSap2000Handler
             iNumPnts = inSapModel.AreaObj.Count()
 
             ' A quad counts as added only when the call returns 0 and the area count grew.
-            ' pointName0 then holds the new area's name for SetProperty.
-            If inSapModel.AreaObj.AddByCoord(4, PntsX, PntsY, PntsZ, pointName0, "Default", "", "Global") = 0 AndAlso iNumPnts <> inSapModel.AreaObj.Count() Then
-                inSapModel.AreaObj.SetProperty(pointName0, mySapArea.AreaProp.Name)
+            ' areaName then holds the new area's name for SetProperty.
+            If inSapModel.AreaObj.AddByCoord(4, PntsX, PntsY, PntsZ, areaName, "Default", "", "Global") = 0 AndAlso iNumPnts <> inSapModel.AreaObj.Count() Then
+                inSapModel.AreaObj.SetProperty(areaName, mySapArea.AreaProp.Name)
             Else
                 Dim triangleAngles(0) As Double
                 Dim x1(0) As Double
@@ -309,16 +307,16 @@ Public Class xSap2000Handler
                 bReturnFlag = GetCoordinatesOfTwoTriangles(triangleAngles, PntsX, PntsY, PntsZ, x1, y1, z1, x2, y2, z2)
                 If bReturnFlag Then
                     iNumPnts = inSapModel.AreaObj.Count
-                    If inSapModel.AreaObj.AddByCoord(3, x1, y1, z1, pointName0, "Default", "", "Global") = 0 Then
+                    If inSapModel.AreaObj.AddByCoord(3, x1, y1, z1, areaName, "Default", "", "Global") = 0 Then
                         If iNumPnts <> inSapModel.AreaObj.Count Then
-                            inSapModel.AreaObj.SetProperty(pointName0, mySapArea.AreaProp.Name)
+                            inSapModel.AreaObj.SetProperty(areaName, mySapArea.AreaProp.Name)
                         End If
                     End If
 
                     iNumPnts = inSapModel.AreaObj.Count
-                    If inSapModel.AreaObj.AddByCoord(3, x2, y2, z2, pointName0, "Default", "", "Global") = 0 Then
+                    If inSapModel.AreaObj.AddByCoord(3, x2, y2, z2, areaName, "Default", "", "Global") = 0 Then
                         If iNumPnts <> inSapModel.AreaObj.Count Then
-                            inSapModel.AreaObj.SetProperty(pointName0, mySapArea.AreaProp.Name)
+                            inSapModel.AreaObj.SetProperty(areaName, mySapArea.AreaProp.Name)
                         End If
                     End If
                 End If
@@ -355,28 +353,28 @@ Public Class xSap2000Handler
             End If
             'The standard coordinate system is oriented CCW.  
             'The user coordinate system is oriented CW.  Use reversed arguments in vector to sap coordinates
-            Dim margin2x2 As New SharpDX.Vector3(-(x(thisNode) - x(prevNode)), _
+            Dim toPrev As New SharpDX.Vector3(-(x(thisNode) - x(prevNode)), _
                                               -(y(thisNode) - y(prevNode)), _
                                               -(z(thisNode) - z(prevNode)))
-            Dim margin3x2 As New SharpDX.Vector3(-(x(thisNode) - x(nextNode)), _
+            Dim toNext As New SharpDX.Vector3(-(x(thisNode) - x(nextNode)), _
                                                  -(y(thisNode) - y(nextNode)), _
                                                  -(z(thisNode) - z(nextNode)))
-            Dim minmargin2x2 As SharpDX.Vector3 = margin2x2
-            Dim minmargin3x2 As SharpDX.Vector3 = margin3x2
+            Dim unitToPrev As SharpDX.Vector3 = toPrev
+            Dim unitToNext As SharpDX.Vector3 = toNext
 
-            minmargin2x2.Normalize()
-            minmargin3x2.Normalize()
+            unitToPrev.Normalize()
+            unitToNext.Normalize()
 
             Dim dotproduct As Single
 
-            dotproduct = SharpDX.Vector3.Dot(minmargin2x2, minmargin3x2)
-            Dim l_margin2x1 As Single = minmargin2x2.Length
-            Dim l_margin3x1 As Single = minmargin3x2.Length
+            dotproduct = SharpDX.Vector3.Dot(unitToPrev, unitToNext)
+            Dim lenToPrev As Single = unitToPrev.Length
+            Dim lenToNext As Single = unitToNext.Length
             Dim NewAng As Single = Math.Acos(dotproduct)
             Dim xProduct As SharpDX.Vector3
-            xProduct = SharpDX.Vector3.Cross(margin2x2, margin3x2)
+            xProduct = SharpDX.Vector3.Cross(toPrev, toNext)
 
-            If (l_margin2x1 * l_margin3x1 * Math.Sin(NewAng)) < 0 Then
+            If (lenToPrev * lenToNext * Math.Sin(NewAng)) < 0 Then
                 NewAng = (2 * Math.PI) - NewAng
             End If
             angles(i) = NewAng * 180 / Math.PI
