@@ -1,12 +1,8 @@
 Imports System.Collections.Generic
 Imports ZENLELIX.ZENLELIXCommon
-Imports ZENLELIX.MathUtil
 Imports ZENLELIX.NAUtil.Common
-Imports ZENLELIX.NAUtil.Gr3D.GR3DUtilities
 Imports ZENLELIX.NAUtil.Gr3D
-Imports SharpDX.DXGI.Device
 Imports ZENLELIX.ExtendedTemplates.DX
-Imports System.ComponentModel.Design.ObjectSelectorEditor
 Imports Microsoft.Win32.SafeHandles
 Imports System.ComponentModel
 
@@ -117,9 +113,9 @@ Public Class cObjectsModel
         myGeometry = X1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
         Dim myGeometryY As cGMEntities = Y1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
         Dim myGeometryZ As cGMEntities = Z1Arrow.GetGlobalMesh(inDispSetting.MeshPrefs)
-        myGeometry.AssignColor((Color.Red.ToArgb))
-        myGeometryY.AssignColor((Color.Green.ToArgb))
-        myGeometryZ.AssignColor((Color.Blue.ToArgb))
+        myGeometry.AssignColor(Color.Red.ToArgb)
+        myGeometryY.AssignColor(Color.Green.ToArgb)
+        myGeometryZ.AssignColor(Color.Blue.ToArgb)
 
 
         ' Both branches merge the triangles of all three arrows into one list. Only the routine
@@ -130,7 +126,7 @@ Public Class cObjectsModel
             myTris1.Add(myGeometryY.GetEntities(eGeomEntityTypes.eTriangles))
             myTris1.Add(myGeometryZ.GetEntities(eGeomEntityTypes.eTriangles))
 
-            AddTrianglesToDXModelMesh(myLineModel, myTris1, (System.Drawing.Color.Gray).ToArgb, True, False)
+            AddTrianglesToDXModelMesh(myLineModel, myTris1, System.Drawing.Color.Gray.ToArgb, True, False)
 
         Else       'if use directx mesh...
 
@@ -139,7 +135,7 @@ Public Class cObjectsModel
             myTris.Add(myGeometryY.GetEntities(eGeomEntityTypes.eTriangles))
             myTris.Add(myGeometryZ.GetEntities(eGeomEntityTypes.eTriangles))
 
-            AddTrianglesToDXModel(myLineModel, myTris, CInt(System.Drawing.Color.Gray.ToArgb), True, False)
+            AddTrianglesToDXModel(myLineModel, myTris, System.Drawing.Color.Gray.ToArgb, True, False)
 
         End If
 
@@ -183,18 +179,18 @@ Public Class cObjectsModel
                     Case eMouseToolTypes.Pointer
 
                     Case eMouseToolTypes.SelectPointer
-                        Dim ModelNames(0) As Integer ' Model names that have been hit
+                        Dim ModelNumbers(0) As Integer ' Model numbers that have been hit
                         Dim Distances(0) As Double ' Distances from the point hit every object chosen
-                        Dim SortedModelNumbs() As String
+                        Dim SortedModelNames() As String
                         ' Hit results are read from index 1. Each hit number is one-based, so 1 is
                         ' subtracted to index Models.
-                        If inDx.GraphicsObjects.PerformHitTest(e.X, e.Y, ModelNames, Distances) = True Then
+                        If inDx.GraphicsObjects.PerformHitTest(e.X, e.Y, ModelNumbers, Distances) = True Then
                             Dim CurrentModelName As String = Me.Name
-                            If Not ModelNames Is Nothing Then
-                                Dim myUbound As Integer = ModelNames.GetUpperBound(0)
-                                ReDim SortedModelNumbs(myUbound)
+                            If Not ModelNumbers Is Nothing Then
+                                Dim myUbound As Integer = ModelNumbers.GetUpperBound(0)
+                                ReDim SortedModelNames(myUbound)
                                 For i As Integer = 1 To myUbound
-                                    SortedModelNumbs(i) = inDx.GraphicsObjects.Models(ModelNames(i) - 1).Name
+                                    SortedModelNames(i) = inDx.GraphicsObjects.Models(ModelNumbers(i) - 1).Name
                                 Next
 
                             End If
@@ -525,7 +521,6 @@ Public Class cModelForSAP
 
     Public Overrides Function UpdateDisplay(ByVal inDx As cGraphicsDX, ByVal inDispSetting As cDisplaySettings) As Boolean
 
-        Dim myName As String = Me.Name
 
         ' The whole scene is rebuilt on each call: frames, then shells, then cables, all under the
         ' model name "SAPModel". Frames, shells and cables must exist, so Initialize has to have

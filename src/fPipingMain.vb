@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports System
 Imports SharpDX.Direct3D
-Imports SharpDX.Direct3D11
 Imports SharpDX
 Imports System.Drawing
 Imports System.Windows.Forms
@@ -16,7 +15,6 @@ Imports mdx = Microsoft.DirectX
 Imports dx9 = Microsoft.DirectX.Direct3D
 Imports ZENLELIX.ZENLELIXCommon.DX11.System
 Imports ZENLELIX.ZENLELIXCommon.DX11.Graphics
-Imports dx11 = SharpDX.Direct3D11
 ''' <summary>
 ''' Dialog that builds a list of template components, previews them and exports them to SAP2000 on
 ''' OK. Every entry in lstMain.Items must sit at the same index as its entry in m_Model.Components,
@@ -76,7 +74,7 @@ Public Class fPipingMain
     ''' <summary>
     ''' Exceptions are ignored because Activated can fire before sys exists.
     ''' </summary>
-    Private Sub fMain_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub fPipingMain_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         If UseDirectX11Code = False Then
             If Not dx Is Nothing Then dx.oneFrameRender()
         Else
@@ -99,7 +97,7 @@ Public Class fPipingMain
             End Try
         End If
     End Sub
-    Private Sub fMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fPipingMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Set Help
         SetHelp(Me, Me.HelpProvider1, 730)
         ' m_Model and myDispSet must exist before UpdateModelAndView below builds the preview.
@@ -130,11 +128,11 @@ Public Class fPipingMain
         Dim HelpPath As String = ""
         Dim SapHelpFileName As String = "SAP2000.chm"
         UseCHMHelpOnly = True
-        Dim msg As String
+        Dim helpKeyword As String
         Try
             ' The topic number is passed as text because SetHelpKeyword takes a string. The
             ' TopicId navigator then treats it as a numeric topic id.
-            msg = HelpTopic
+            helpKeyword = HelpTopic
             If HelpPath = "" Then
                 ' Help is in same folder as the main executable (in this library)
                 MyHelpProvider.HelpNamespace = My.Application.Info.DirectoryPath & "\" & SapHelpFileName
@@ -142,7 +140,7 @@ Public Class fPipingMain
                 ' Run from source code: help is pointed to SAP2000 application
                 MyHelpProvider.HelpNamespace = HelpPath & SapHelpFileName
             End If
-            MyHelpProvider.SetHelpKeyword(MyForm, msg)
+            MyHelpProvider.SetHelpKeyword(MyForm, helpKeyword)
             MyHelpProvider.SetHelpNavigator(MyForm, HelpNavigator.TopicId)
         Catch ex As Exception
         End Try
@@ -210,7 +208,7 @@ Public Class fPipingMain
                     End If
                     ' The ortho zoom is used for OrthoCode 3 or 4, or for an aperture of 0, which
                     ' UpdateModelAndView sets for orthographic projection.
-                    If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+                    If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                         dx.PerformZoomWheelInOrthoMode(myZoomFactor, e.X, e.Y)
                     Else
                         dx.PerformZoomWheelIn3D(myZoomFactor, e.X, e.Y)
@@ -224,7 +222,7 @@ Public Class fPipingMain
             End If
         End If
     End Sub
-    Private Sub Pic_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseDown
+    Private Sub picMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseDown
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseDown(sender, e)
@@ -248,7 +246,7 @@ Public Class fPipingMain
             End Select
         End If
     End Sub
-    Private Sub Picturebox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
+    Private Sub picMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseMove
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseMove(sender, e)
@@ -262,7 +260,7 @@ Public Class fPipingMain
             End If
         End If
     End Sub
-    Private Sub Pic_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseUp
+    Private Sub picMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMain.MouseUp
         If UseDirectX11Code = True Then
             If Not sys Is Nothing Then
                 sys.FormMouseUp(sender, e)
@@ -588,7 +586,7 @@ Public Class fPipingMain
         '
         Dim myZoomFactor As Double = 0.9
         If Not dx Is Nothing Then
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                 dx.PerformZoomWheelInOrthoMode(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
             Else
                 dx.PerformZoomWheelIn3D(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
@@ -612,7 +610,7 @@ Public Class fPipingMain
         '
         Dim myZoomFactor As Double = 1.1
         If Not dx Is Nothing Then
-            If m_OrthoView = 3 Or m_OrthoView = 4 Or m_AperAngle = 0 Then
+            If m_OrthoView = cGraphicsDX.eOrtho.ISO Or m_OrthoView = cGraphicsDX.eOrtho.ISO2 Or m_AperAngle = 0 Then
                 dx.PerformZoomWheelInOrthoMode(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
             Else
                 dx.PerformZoomWheelIn3D(myZoomFactor, picMain.Width / 2, picMain.Height / 2)
@@ -723,14 +721,14 @@ Public Class fPipingMain
     ''' one is left as is. On failed initialization the preview is hidden, but sys stays assigned.
     ''' </summary>
     Private Sub StartRenderedView(Optional ByVal inRenewDx As Boolean = False)
-        Dim asyncSharders() As String = New String(0) {}
+        Dim errors() As String = New String(0) {}
         If sys Is Nothing OrElse inRenewDx = True Then
             If Not sys Is Nothing Then sys.Shutdown()
             sys = New ZENLELIX.ZENLELIXCommon.DX11.System.System
             Try
                 If InitializeSystem(sys) Then
                     sys.Enabled = True
-                    sys.Run(picMain, asyncSharders)
+                    sys.Run(picMain, errors)
                     sys.RenderFrame()
                     sys.CurrentMouseMode = "DynamicRotation"
                     sys.FixedMouseMode = True
@@ -747,7 +745,7 @@ Public Class fPipingMain
     ''' False so the caller can hide the preview.
     ''' </summary>
     Private Function InitializeSystem(ByRef ts As ZENLELIX.ZENLELIXCommon.DX11.System.System) As Boolean
-        Dim asyncSharders() As String = New String(0) {}
+        Dim errors() As String = New String(0) {}
         m_Model.DisplaySettings = myDispSet
         m_Model.UpdateComponentMesh()
         Dim tempbounds As sBounds3D = m_Model.ComputeBounds
@@ -773,8 +771,8 @@ Public Class fPipingMain
         If ts.InitializeConfiguration("Dx view", picMain.Width, picMain.Height) = False Then Return False
         ts.InitializeWindows(picMain)
         If Not ts.InitializeInput() Then Return False
-        asyncSharders = New String(0) {}
-        If Not ts.InitializeGraphics(picMain, asyncSharders) Then Return False
+        errors = New String(0) {}
+        If Not ts.InitializeGraphics(picMain, errors) Then Return False
         ' Direct3D Graphic Class
         Try
             Dim gd As ZENLELIX.ZENLELIXCommon.DX11.Graphics.Graphics = ts.Graphics
@@ -785,7 +783,7 @@ Public Class fPipingMain
             ts.SetScreenNear(CSng(Tdist * 0.01))
             ts.SetScreendepth(CSng(Tdist * 10))
             ts.SetZoomFactor(CSng(Tdist * 0.01))
-            gd.InitializeD3D(ts.Configuration, picMain.Handle, asyncSharders)
+            gd.InitializeD3D(ts.Configuration, picMain.Handle, errors)
             gd.InitializeCamera(Me.EyePosition.X, Me.EyePosition.Y, Me.EyePosition.Z, Me.FocusPosition.X, Me.FocusPosition.Y, Me.FocusPosition.Z)
             Dim mNewModelElements As Lines.ModelFormat() = Me.InitializeConnectionLines()
             ' Empty vertex arrays are skipped. The floor is always created because it never has
@@ -878,7 +876,6 @@ Public Class fPipingMain
         For T As Integer = 0 To NumTriangles - 1
             If TypeOf Items.Item(T) Is cGMTriangle Then
                 Dim ThisTri As cGMTriangle = DirectCast(Items.Item(T), cGMTriangle)
-                Dim myArgb As Integer
                 Dim myColor As System.Drawing.Color
                 Dim transFactor As Integer = 255
                 myColor = System.Drawing.Color.Red
@@ -1137,28 +1134,27 @@ Public Class fPipingMain
         Dim II As Integer = -1
         For T As Integer = 1 To NumLines
             If TypeOf Items.Item(T) Is cGMLine Then
-                Dim ThisTri As cGMLine = DirectCast(Items.Item(T), cGMLine)
-                Dim myArgb As Integer
+                Dim ThisLine As cGMLine = DirectCast(Items.Item(T), cGMLine)
                 Dim myColor As System.Drawing.Color
                 Dim transFactor As Integer = 255
                 ' transFactor is passed ByRef and may be lowered by ConvertIntegerToColor. It must
                 ' be read after this call for the alpha of this line.
-                myColor = ConvertIntegerToColor(ThisTri.Color, transFactor)
+                myColor = ConvertIntegerToColor(ThisLine.Color, transFactor)
                 Dim Tempcolor4 As New SharpDX.Color4(CSng(myColor.R / 256), CSng(myColor.G / 256), CSng(myColor.B / 256), CSng(transFactor / 255))
                 ' Vertex: A
                 II = II + 1
                 With myModel(II)
-                    .x = CSng(ThisTri.Pt1.X)
-                    .y = CSng(ThisTri.Pt1.Y)
-                    .z = CSng(ThisTri.Pt1.Z)
+                    .x = CSng(ThisLine.Pt1.X)
+                    .y = CSng(ThisLine.Pt1.Y)
+                    .z = CSng(ThisLine.Pt1.Z)
                     .clr = Tempcolor4
                 End With
                 ' Vertex: B
                 II = II + 1
                 With myModel(II)
-                    .x = CSng(ThisTri.Pt2.X)
-                    .y = CSng(ThisTri.Pt2.Y)
-                    .z = CSng(ThisTri.Pt2.Z)
+                    .x = CSng(ThisLine.Pt2.X)
+                    .y = CSng(ThisLine.Pt2.Y)
+                    .z = CSng(ThisLine.Pt2.Z)
                     .clr = Tempcolor4
                 End With
 
