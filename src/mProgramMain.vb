@@ -18,8 +18,8 @@ Friend Module mProgramMain
             Return
         End If
         Dim f As New fPipingMain
-        ' Without a code the units are those the new instance starts in: 3, kip_in_F.
-        Dim units As Integer = 3
+        ' Without a code the units are those the new instance starts in: kip_in_F.
+        Dim units As Integer = SAP2000v18.eUnits.kip_in_F
         If args.Length = 3 Then
             f.ProcessProgramName = args(0)
             f.ProcessID = args(1)
