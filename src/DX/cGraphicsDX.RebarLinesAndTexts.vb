@@ -9,10 +9,6 @@ Imports Microsoft.DirectX.Direct3D
 Namespace DX
 Partial Public Class cGraphicsDX
 
-#Region "Members"
-
-#End Region
-
 #Region "Methods"
     'Method to geometry of reinforcement rebars
     Private Sub LoadGeometryRebarTriangles()
